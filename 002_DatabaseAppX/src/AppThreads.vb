@@ -1,0 +1,167 @@
+Imports NameSpaceX
+
+Module AppThreads
+
+    Public WithEvents TimerX As New Timer()
+    Public CounterX As Byte = 0
+    Public WithEvents workerX As New System.ComponentModel.BackgroundWorker
+
+    Sub DoWorkReportCompleteSchema(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Try
+
+            If Reporting.ReportCompleteSchema(DirectCast(e.Argument, String)) = False Then
+                ' Setting Cancel here makes RunWorkerCompleted see e.Cancelled and show "Operation
+                ' cancelled." rather than "Operation complete."
+                e.Cancel = True
+            End If
+
+        Catch ex As Exception
+
+            ' The exception is handled inside DoWork, so e.Error stays Nothing and the completion
+            ' handler shows the cancelled or complete status.
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+
+    End Sub
+
+    Sub DoWorkGetTables(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Try
+
+            ' The caller must pack the ArrayList in this order: DataSet, selection, columns to
+            ' fetch, key names, procedure list. A wrong type throws here and is caught below.
+            Dim args As ArrayList = CType(e.Argument, ArrayList)
+            Dim dsX As DataSet = CType(args(0), DataSet)
+            Dim Selection As String = DirectCast(args(1), String)
+            Dim ColumnsToFetch As Dictionary(Of String, String) = CType(args(2), Dictionary(Of String, String))
+            Dim PrimaryKeyNames As Dictionary(Of String, String) = CType(args(3), Dictionary(Of String, String))
+            Dim ProcedureGeneratedList As List(Of String) = CType(args(4), List(Of String))
+            Data.GetTablesAndMetaData(dsX, Selection, ColumnsToFetch, PrimaryKeyNames, ProcedureGeneratedList)
+
+        Catch ex As Exception
+
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+
+    End Sub
+
+    Sub DoWorkUpdateDatabase(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Try
+
+            ' The expected order is string, DataSet, filter, original schema.
+            Dim ArgsList1 As ArrayList = CType(e.Argument, ArrayList)
+            Dim strX As String = DirectCast(ArgsList1(0), String)
+            Dim dsX As DataSet = CType(ArgsList1(1), DataSet)
+            Dim stmFilter As String = DirectCast(ArgsList1(2), String)
+            Dim OriginalSchema As String = DirectCast(ArgsList1(3), String)
+            Data.UpdateDatabase(strX, dsX, stmFilter, OriginalSchema)
+
+        Catch ex As Exception
+
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+
+    End Sub
+
+    Sub DoWorkReorderKeys(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+
+        Try
+
+            ' The expected order is DataSet, table, order column, primary key, foreign key,
+            ' selection, child table.
+            Dim FuncArgs As ArrayList = CType(e.Argument, ArrayList)
+            Dim dsX As DataSet = CType(FuncArgs(0), DataSet)
+            Dim TableName As String = DirectCast(FuncArgs(1), String)
+            Dim ColumnToOrderBy As String = DirectCast(FuncArgs(2), String)
+            Dim PKeyName As String = DirectCast(FuncArgs(3), String)
+            Dim FKeyName As String = DirectCast(FuncArgs(4), String)
+            Dim Selection As String = DirectCast(FuncArgs(5), String)
+            Dim ChildTable As String = DirectCast(FuncArgs(6), String)
+            Data.ReorderKeys(dsX, TableName, ColumnToOrderBy, PKeyName, FKeyName, Selection, ChildTable)
+
+        Catch ex As Exception
+
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+
+    End Sub
+
+    Sub ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles workerX.ProgressChanged
+
+        Try
+
+            ' Controls are touched only while the form exists and is not being disposed.
+            If My.Forms.Startup IsNot Nothing AndAlso Not My.Forms.Startup.Disposing Then
+                If workerX.CancellationPending Then
+                    FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Cancellation pending.")
+                Else
+                    ' Progress is applied only while the bar is below its maximum, so reports
+                    ' after it fills are ignored. The status shows the value as a share of the
+                    ' maximum: 50 against a maximum of 200 shows "25%".
+                    If CInt(My.Forms.Startup.progbarX.Value) < My.Forms.Startup.progbarX.Maximum Then
+                        My.Forms.Startup.progbarX.Value = e.ProgressPercentage
+                        FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Working ... " & Math.Round(e.ProgressPercentage / My.Forms.Startup.progbarX.Maximum * 100, 0) & "% ")
+                    End If
+                End If
+            End If
+
+        Catch ex As Exception
+
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+
+    End Sub
+
+    Sub RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles workerX.RunWorkerCompleted
+
+        Try
+
+            If My.Forms.Startup IsNot Nothing Then
+                If Not (My.Forms.Startup.Disposing Or My.Forms.Startup.IsDisposed) Then
+                    If e.Error IsNot Nothing Then
+                        FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Error condition encountered.")
+                        MessageControl.ErrMsgX(e.Error, "", True)
+                    ElseIf e.Cancelled Then
+                        FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Operation cancelled.")
+                    Else
+                        FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Operation complete.")
+                    End If
+                End If
+            End If
+
+            ' The timer starts even when the form is gone, so "Ready." follows two seconds after
+            ' every completion.
+            TimerX.Interval = 2000
+            TimerX.Start()
+
+        Catch ex As Exception
+
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+
+    End Sub
+
+    Sub TimerHandler(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerX.Tick
+        Try
+
+            ' Stopping first makes the reset run once per completion instead of every interval.
+            TimerX.Stop()
+            My.Forms.Startup.progbarX.Visible = False
+            FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Ready.")
+
+        Catch ex As Exception
+
+            MessageControl.ErrMsgX(ex, "", True)
+
+        End Try
+    End Sub
+
+End Module

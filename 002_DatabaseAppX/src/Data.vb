@@ -371,10 +371,10 @@ Public Class Data
                 If constraintx.KeyName Is Nothing And tableX.Columns.Contains(constraintx.Name) Then
 
                     'For all table, .Adds values whose keys are The Primary key
-                    'and the counting counter are equal to zero must be
-                    'excluded as this will trigger violations as Dataset table
+                    'must be excluded, wherever the key stands in the list,
+                    'as this will trigger violations as Dataset table
                     'PK will already be figured out in other parts of the dataset
-                    If constraintx.Name = KeyNameX And ConstraintCounter = 0 Then
+                    If constraintx.Name = KeyNameX Then
                         'Do nothing. skip Primary key
                     ElseIf constraintx.Type = FormControlType.MaskBox And _
                         tableX.Columns(constraintx.Name).DataType.Name = "DateTime" Then
@@ -419,7 +419,7 @@ Public Class Data
                     'here                
 
                     datarowx(constraintx.KeyName) = _
-                        FindForeignKey(WELRINIXDataSet.Tables(constraintx.Table), _
+                        FindForeignKey(SNLDataSet.Tables(constraintx.Table), _
                         CStr(CType(formX.Controls("lst" & constraintx.Name), ListBox).SelectedValue), _
                         constraintx.Name, constraintx.KeyName)
 
@@ -548,7 +548,7 @@ Public Class Data
 
                     End If
                     tableX.DefaultView(RowX)(constraintx.KeyName) = _
-                        FindForeignKey(WELRINIXDataSet.Tables(constraintx.Table), _
+                        FindForeignKey(SNLDataSet.Tables(constraintx.Table), _
                         CStr(CType(formX.Controls("lst" & constraintx.Name), ListBox).SelectedValue), _
                         constraintx.Name, constraintx.KeyName)
 
@@ -768,7 +768,7 @@ Public Class Data
             workerX.ReportProgress(ControlCounter)
 
             'accept changes of the parent table.
-            UpdateDatabase(ConfigFile.Connection.ConnectionString, WELRINIXDataSet, _
+            UpdateDatabase(ConfigFile.Connection.ConnectionString, SNLDataSet, _
                             NewChildDataTable.TableName, NewChildSQLSelect)
             ControlCounter += 1
             workerX.ReportProgress(ControlCounter)

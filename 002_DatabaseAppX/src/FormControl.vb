@@ -576,6 +576,55 @@ Public Class FormControl
 
     End Sub
 
+    ''' <summary>
+    ''' Builds the Startup menu, drawn by RenderX, and joins each item to its Startup handler. Item names
+    ''' equal their texts, since handlers look items up by name.
+    ''' </summary>
+    Public Shared Sub BuildMenuStrip(ByRef formX As Form, ByRef menuX As MenuStrip)
+        Try
+            Dim StartupX As Startup = CType(formX, Startup)
+            Dim MenuItemX As ToolStripMenuItem
+
+            MenuItemX = New ToolStripMenuItem("Database") With {.Name = "Database"}
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Data Path", Nothing, AddressOf StartupX.btnDataPathClick, "Data Path"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Get Database", Nothing, AddressOf StartupX.btnGetDatabaseClick, "Get Database"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Backup", Nothing, AddressOf StartupX.btnBackupClick, "Backup"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Restore", Nothing, AddressOf StartupX.btnRestoreClick, "Restore"))
+            menuX.Items.Add(MenuItemX)
+
+            MenuItemX = New ToolStripMenuItem("Reports") With {.Name = "Reports"}
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Report Schema", Nothing, AddressOf StartupX.btnReportSchemaClick, "Report Schema"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("View Text Reports", Nothing, AddressOf StartupX.btnViewTextReportsClick, "View Text Reports"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("View XML Reports", Nothing, AddressOf StartupX.btnViewXMLReportsClick, "View XML Reports"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Enable XML", Nothing, AddressOf StartupX.btnEnableXMLClick, "Enable XML") With {.CheckOnClick = True})
+            menuX.Items.Add(MenuItemX)
+
+            MenuItemX = New ToolStripMenuItem("Options") With {.Name = "Options"}
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Background Image", Nothing, AddressOf StartupX.btnBackgroundImageClick, "Background Image"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Startup Image", Nothing, AddressOf StartupX.btnBackgroundImageClick, "Startup Image"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Form Icon", Nothing, AddressOf StartupX.btnFormIconClick, "Form Icon"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Grid && Label Color", Nothing, AddressOf StartupX.btnHideClick, "Grid & Label Color"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Database Key Reorder", Nothing, AddressOf StartupX.btnCancelClick, "Database Key Reorder"))
+            menuX.Items.Add(MenuItemX)
+
+            MenuItemX = New ToolStripMenuItem("Help") With {.Name = "Help"}
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("Contents", Nothing, AddressOf StartupX.btnContentsClick, "Contents"))
+            MenuItemX.DropDownItems.Add(New ToolStripMenuItem("About", Nothing, AddressOf StartupX.btnAboutClick, "About"))
+            menuX.Items.Add(MenuItemX)
+
+            menuX.Name = "menustripX"
+            menuX.Renderer = New RenderX
+            menuX.BackColor = Color.Black
+            For Each MenuItemX In menuX.Items
+                MenuItemX.ForeColor = ConfigFile.Application.UnchangedRecordColor
+            Next
+            formX.MainMenuStrip = menuX
+            formX.Controls.Add(menuX)
+        Catch ex As Exception
+            MessageControl.ErrMsgX(ex)
+        End Try
+    End Sub
+
     Public Shared Sub SetStatusMessage(ByRef lblX As ToolStripStatusLabel, ByVal stringX As String)
         Dim strX As New StringBuilder
         strX.Append("Status :  ")
@@ -697,7 +746,11 @@ Public Class FormControl
                 ' Together with ReadOnly and the disabled add and delete options, this means rows
                 ' can only change from code, never through the grid.
                 .EditMode = DataGridViewEditMode.EditProgrammatically
-                .EditingPanel.Enabled = False
+                Try
+                    .EditingPanel.Enabled = False
+                Catch ex As NotImplementedException
+                    ' Mono's DataGridView has no editing panel; the grid is read-only either way.
+                End Try
                 .EnableHeadersVisualStyles = False
                 .ForeColor = ConfigFile.Application.UnchangedRecordColor
                 .GridColor = Color.Black
@@ -727,6 +780,8 @@ Public Class FormControl
 
                 End If
 
+                ' Mono fills a grid's columns only once it has a BindingContext; this is the form's.
+                .BindingContext = formX.BindingContext
                 .DataSource = BindingX
             End With
 

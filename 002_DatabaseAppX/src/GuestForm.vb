@@ -116,6 +116,16 @@ Public Class GuestForm : Inherits ParentFormX
     End Sub
 
 
+    ''' <summary>
+    ''' Names the form (PrimaryBuild and ChildformX test the name) and sizes it for the grid, the
+    ''' buttons right of it, the navigator under it and the legend.
+    ''' </summary>
+    Public Overrides Sub AdjustForm()
+        Me.Name = "frmGuest"
+        Me.Text = "Guest List"
+        Me.Size = New Size(780, 640)
+    End Sub
+
     Public Overrides Sub AdjustControls()
         Try
 

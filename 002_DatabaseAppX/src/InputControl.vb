@@ -93,7 +93,7 @@ Public Class InputControl
                     Else
                         ' A field that users may not edit must already be read-only; an editable
                         ' one is reported as an error.
-                        If Not CType(formX.Controls("txt" & ConstraintX.Name), TextBox).ReadOnly = False Then
+                        If CType(formX.Controls("txt" & ConstraintX.Name), TextBox).ReadOnly = False Then
                             Throw New Exception("Uneditable user control is in editable state.")
                         End If
                     End If
@@ -318,13 +318,13 @@ Public Class InputControl
                 ' Edits are recorded only while the buttons are in EditsAllowed or
                 ' UnCommittedChanges.
                 If (.ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.EditsAllowed Or .ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.UnCommittedChanges) Then
-                    UpdateDataTableRow(senderX, senderX.ConstraintsX, Main.WELRINIXDataSet.Tables(senderX.PrimaryTableName), senderX.NavX.CurrentIndex)
+                    UpdateDataTableRow(senderX, senderX.ConstraintsX, Main.SNLDataSet.Tables(senderX.PrimaryTableName), senderX.NavX.CurrentIndex)
 
                     ' NavX.CurrentIndex is used both as a DefaultView index and as a gridPrimary
                     ' row index, so the two must list rows in the same order. Each index enters
                     ' ModifiedRowList once, only when the row's state is Modified, and is taken
                     ' out of DeletedRowList.
-                    If Not .TableStateX.ModifiedRowList.Contains(.NavX.CurrentIndex) And Main.WELRINIXDataSet.Tables(senderX.PrimaryTableName).DefaultView(.NavX.CurrentIndex).Row.RowState = DataRowState.Modified Then
+                    If Not .TableStateX.ModifiedRowList.Contains(.NavX.CurrentIndex) And Main.SNLDataSet.Tables(senderX.PrimaryTableName).DefaultView(.NavX.CurrentIndex).Row.RowState = DataRowState.Modified Then
                         .TableStateX.ModifiedRowList.Add(.NavX.CurrentIndex)
                         If .TableStateX.DeletedRowList.Contains(.NavX.CurrentIndex) Then
                             .TableStateX.DeletedRowList.Remove(.NavX.CurrentIndex)

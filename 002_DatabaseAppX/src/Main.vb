@@ -25,7 +25,7 @@ Module Main
     Public frmUnknownShow As UnknownShowForm
     Public frmUnknownSketches As UnknownSketchesForm
 
-    Public WithEvents SNLDataSet As New Data.DataSet
+    Public WithEvents SNLDataSet As New System.Data.DataSet
     Public TableCollectionX As New DataTable
     Public ForeignKeyCollectionX As New DataTable
     Public ColumnCollectionX As New DataTable

@@ -126,7 +126,7 @@ Partial Public MustInherit Class ParentFormX
             ' The worker reads this list by position, so the dataset, table name, SQL commands,
             ' request list and auto-increment list must stay in this order.
             Dim argumentList As ArrayList = New ArrayList
-            argumentList.Add(Main.WELRINIXDataSet)
+            argumentList.Add(Main.SNLDataSet)
             argumentList.Add(PrimaryTableName)
             argumentList.Add(Main.TableNameSQLCommands)
             argumentList.Add(TableRequestList)
@@ -142,11 +142,12 @@ Partial Public MustInherit Class ParentFormX
             Startup.progbarX.Maximum = TableRequestList.Count + 7
             ' RunWorkerAsync must be last in order to work properly
             RemoveHandler workerX.DoWork, AddressOf DoWorkUpdateDatabase
-            ' RemoveHandler on a handler that is not attached does nothing, so clearing all three
+            ' RemoveHandler on a handler that is not attached does nothing, so clearing all four
             ' DoWork handlers first leaves only DoWorkGetTables attached however often this runs.
             ' Without it, repeated calls would stack handlers and run the table load more than
             ' once.
             RemoveHandler workerX.DoWork, AddressOf DoWorkReportCompleteSchema
+            RemoveHandler workerX.DoWork, AddressOf DoWorkReorderKeys
             RemoveHandler workerX.DoWork, AddressOf DoWorkGetTables
             AddHandler workerX.DoWork, AddressOf DoWorkGetTables
             workerX.RunWorkerAsync(argumentList)
@@ -185,7 +186,7 @@ Partial Public MustInherit Class ParentFormX
             ControlInputs.SetControlLocks(Me, True, ConstraintsX)
 
             ' Build primary datagrid
-            BuildDataGridView(Main.WELRINIXDataSet, bindPrimary, "gridPrimary", PrimaryTableName)
+            BuildDataGridView(Main.SNLDataSet, bindPrimary, "gridPrimary", PrimaryTableName)
 
             ' Build control buttons ( Add, Save, Cancel, Delete, Re-add) 
             BuildButtons(Me, ParentButtonNames)
@@ -201,7 +202,7 @@ Partial Public MustInherit Class ParentFormX
 
             ' Build navigator control
             NavX = New NavControlX
-            NavX.AssignNavX(Main.WELRINIXDataSet.Tables(PrimaryTableName), 1, 14, True)
+            NavX.AssignNavX(Main.SNLDataSet.Tables(PrimaryTableName), 1, 14, True)
             AddHandler NavX.TotalRecordsChange, AddressOf UpdateRecordTotals
             AddHandler NavX.TextBoxChange, AddressOf NavXTextBoxChange
             ' NavX is centred 70 pixels left of the middle and placed 50 pixels above the bottom
@@ -269,31 +270,31 @@ Partial Public MustInherit Class ParentFormX
                     If CType(sender, Button).Name = "btnSave" Then
                         ' The DataView and bindPrimary are given the same sort so that a view
                         ' index and a binding position refer to the same row.
-                        Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .AlternateDefaultViewSortOrder
+                        Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .AlternateDefaultViewSortOrder
                         .bindPrimary.Sort = .AlternateDefaultViewSortOrder
                         ' Under the alternate order, the secondary and primary key pair is read
                         ' from NavX.LastIndex. The view then returns to the default order and
                         ' finds that pair, so the default sort must be exactly those two columns
                         ' in that order.
-                        KeyValues(0) = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.LastIndex)(.SecondaryTablePrimaryKeyName)
-                        KeyValues(1) = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.LastIndex)(.PrimaryTablePrimaryKeyName)
-                        Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .DefaultViewSortOrder
+                        KeyValues(0) = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.LastIndex)(.SecondaryTablePrimaryKeyName)
+                        KeyValues(1) = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.LastIndex)(.PrimaryTablePrimaryKeyName)
+                        Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .DefaultViewSortOrder
                         .bindPrimary.Sort = .DefaultViewSortOrder
-                        .NavX.CurrentIndex = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Find(KeyValues)
-                    ElseIf Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .DefaultViewSortOrder Then
+                        .NavX.CurrentIndex = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Find(KeyValues)
+                    ElseIf Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .DefaultViewSortOrder Then
                         ' Find with a single key only works while the alternate sort has exactly
                         ' one column. It returns -1 when no row matches, and that value goes on to
                         ' NavX.CurrentIndex and bindPrimary.Position.
-                        Dim Key As Object = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.CurrentIndex)(.PrimaryTablePrimaryKeyName)
-                        Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .AlternateDefaultViewSortOrder
+                        Dim Key As Object = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.CurrentIndex)(.PrimaryTablePrimaryKeyName)
+                        Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .AlternateDefaultViewSortOrder
                         .bindPrimary.Sort = .AlternateDefaultViewSortOrder
-                        .NavX.CurrentIndex = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Find(Key)
-                    ElseIf Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .AlternateDefaultViewSortOrder Then
-                        KeyValues(0) = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView(NavX.CurrentIndex)(.SecondaryTablePrimaryKeyName)
-                        KeyValues(1) = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.CurrentIndex)(.PrimaryTablePrimaryKeyName)
-                        Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .DefaultViewSortOrder
+                        .NavX.CurrentIndex = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Find(Key)
+                    ElseIf Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .AlternateDefaultViewSortOrder Then
+                        KeyValues(0) = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView(NavX.CurrentIndex)(.SecondaryTablePrimaryKeyName)
+                        KeyValues(1) = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView(.NavX.CurrentIndex)(.PrimaryTablePrimaryKeyName)
+                        Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = .DefaultViewSortOrder
                         .bindPrimary.Sort = .DefaultViewSortOrder
-                        .NavX.CurrentIndex = Main.WELRINIXDataSet.Tables(.PrimaryTableName).DefaultView.Find(KeyValues)
+                        .NavX.CurrentIndex = Main.SNLDataSet.Tables(.PrimaryTableName).DefaultView.Find(KeyValues)
                     Else
                         ' If the view is in neither known sort order, this throws and ErrMsgX
                         ' reports it, so the position is left unchanged.
@@ -331,6 +332,54 @@ Partial Public MustInherit Class ParentFormX
             ' position fails.
             PopulateControls()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows the record at NavX.CurrentIndex of the primary table's DefaultView in the input controls.
+    ''' </summary>
+    Public Sub PopulateControls()
+        Try
+            If NavX Is Nothing OrElse NavX.TotalRecords = 0 Then Exit Sub
+            Dim RowX As DataRowView = Main.SNLDataSet.Tables(PrimaryTableName).DefaultView(NavX.CurrentIndex)
+            For Each ItemX As ConstraintX In ConstraintsX
+                If ItemX.Type = FormControlType.PictureBox Then
+                    ControlInputs.HandlePreviewImage(Me, Me.Controls("txt" & ItemX.Name & "Path").Text, "pic" & ItemX.Name)
+                    Continue For
+                End If
+                Dim ValueX As Object
+                If ItemX.KeyName Is Nothing Then
+                    ValueX = RowX(ItemX.Name)
+                Else
+                    ' A key field shows the value its own table holds for the row's key.
+                    ValueX = Data.LocateTableValue(Main.SNLDataSet.Tables(ItemX.Table), _
+                                If(IsDBNull(RowX(ItemX.KeyName)), Nothing, RowX(ItemX.KeyName).ToString), ItemX.Name)
+                End If
+                If ItemX.Type = FormControlType.CheckBox Then
+                    CType(Me.Controls("chk" & ItemX.Name), CheckBox).Checked = (Not IsDBNull(ValueX)) AndAlso CBool(ValueX)
+                ElseIf ItemX.Type = FormControlType.MaskBox Then
+                    If IsDBNull(ValueX) OrElse ValueX.ToString = String.Empty Then
+                        Me.Controls("msk" & ItemX.Name).Text = String.Empty
+                    Else
+                        CType(Me.Controls("msk" & ItemX.Name), MaskedTextBox).Mask = SetTextBoxMask(CDate(ValueX))
+                        Me.Controls("msk" & ItemX.Name).Text = CDate(ValueX).ToString("d")
+                    End If
+                Else
+                    ' Tag keeps the shown text, so EditDetected sees only real edits.
+                    Me.Controls("txt" & ItemX.Name).Text = ValueX.ToString
+                    Me.Controls("txt" & ItemX.Name).Tag = Me.Controls("txt" & ItemX.Name).Text
+                End If
+            Next
+        Catch ex As Exception
+            ErrMsgX(ex, "", True)
+        End Try
+    End Sub
+
+    ' A table form that its user closes is hidden, so Show Table can bring it back.
+    Public Sub FormClosingX(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+            Me.Hide()
+        End If
     End Sub
 
     Public Sub UpdateRecordTotals()

@@ -232,7 +232,7 @@ Partial Public Class SearchBoxX
 	End Sub
 
 	'button handler - closes Form
-	Public Sub btnCloseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+	Public Sub btnCloseClick(ByVal sender As Object, ByVal e As System.EventArgs)
 		Try
 			' Detaches the tick handler before the form is disposed.
 			RemoveHandler BlinkingTextTimer.Tick, AddressOf BlinkingTextTimer_Tick
@@ -243,7 +243,7 @@ Partial Public Class SearchBoxX
 		End Try
 	End Sub
 
-	Public Sub btnSearchClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+	Public Sub btnSearchClick(ByVal sender As Object, ByVal e As System.EventArgs)
 		Try
 			NavX.CurrentIndex = Search(TableX, SearchX, NavX.CurrentIndex)
 		Catch ex As Exception

@@ -258,6 +258,16 @@ Partial Public Class SketchForm
 #End Region ' Data Related Methods
 #Region "Form Control Placement"
     ''' <summary>
+    ''' Names the form (PrimaryBuild and ChildformX test the name) and sizes it for the grid, the
+    ''' buttons right of it, the navigator under it and the legend.
+    ''' </summary>
+    Public Overrides Sub AdjustForm()
+        Me.Name = "frmSketch"
+        Me.Text = "Sketch List"
+        Me.Size = New Size(880, 770)
+    End Sub
+
+    ''' <summary>
     ''' Each With block shifts one generated control by a fixed offset from where it already is.
     ''' Running this twice would move everything twice.
     ''' </summary>

@@ -90,6 +90,7 @@ Partial Public Class Startup
             'Build the graphical parts of the form that need to pop in early 
             'Set up common elements of the UI and some dropdowns
             'Handle Database Selection and Data Loads
+            Main.DetermineFormLocation(Me)
             Using g As Graphics = Me.CreateGraphics()
                 Dim dpiX As Object = CInt(g.DpiX)
                 ' The scale factor grows by a third for every 24 dpi over 96: 96 dpi gives 1.0,
@@ -380,10 +381,11 @@ Partial Public Class Startup
             progbarX.Value = 0
             progbarX.Visible = True
             FormControl.SetStatusMessage(statlblX, "Working ...")
-            ' RemoveHandler on a handler that is not attached does nothing, so removing all three
+            ' RemoveHandler on a handler that is not attached does nothing, so removing all four
             ' before adding one leaves exactly one DoWork handler. RunWorkerAsync throws if the
             ' worker is still busy, and that is caught below.
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
+            RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReorderKeys
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkUpdateDatabase
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReportCompleteSchema
             AddHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReportCompleteSchema
@@ -691,9 +693,10 @@ Partial Public Class Startup
             ' There is one step per requested table plus seven: 11 for the four tables ReorderKeys
             ' adds, and 7 when the list is empty.
             progbarX.Maximum = (TableRequestList.Count + 7)
-            'Remove prior thread procedures (update requires most prior functionality so all three removed as precaution
+            'Remove prior thread procedures (update requires most prior functionality so all four removed as precaution
             'should a method not need one prior it will not hang.
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkUpdateDatabase
+            RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReorderKeys
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReportCompleteSchema
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
             AddHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables

@@ -138,6 +138,16 @@ Public Class UnknownShowForm
 
 
     ''' <summary>
+    ''' Names the form (PrimaryBuild and ChildformX test the name) and sizes it for the grid, the
+    ''' buttons right of it, the navigator under it and the legend.
+    ''' </summary>
+    Public Overrides Sub AdjustForm()
+        Me.Name = "frmUnknownShow"
+        Me.Text = "Unknown Show"
+        Me.Size = New Size(780, 640)
+    End Sub
+
+    ''' <summary>
     ''' Moves and sizes the labels, text boxes and list boxes relative to where they start.
     ''' </summary>
     Public Overrides Sub AdjustControls()

@@ -223,6 +223,16 @@ Partial Public Class UnknownSketchesForm : Inherits ChildformX
         ConstraintsX.Add(TempConstraint)
     End Sub
 
+    ''' <summary>
+    ''' Names the form (PrimaryBuild and ChildformX test the name) and sizes it for the grid, the
+    ''' buttons right of it, the navigator under it and the legend.
+    ''' </summary>
+    Public Overrides Sub AdjustForm()
+        Me.Name = "frmUnknownSketches"
+        Me.Text = "Unknown Sketches"
+        Me.Size = New Size(880, 760)
+    End Sub
+
     Public Overrides Sub AdjustControls()
         Try
             Dim InpValHorzAmt As Integer = 0

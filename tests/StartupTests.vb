@@ -110,6 +110,9 @@ Public Class StartupTests
         StartupX.btnApplyClick(Nothing, EventArgs.Empty)
         Assert.Equal(Color.Violet, DatabaseAppX.My.MySettings.Default.DefaultFontColor_Unchanged)
         Assert.Equal(Color.Violet, StartupX.Controls("lblTableNameX").ForeColor)
+        DatabaseAppX.My.MySettings.Default.Reload()
+        Assert.Equal(Color.Violet, DatabaseAppX.My.MySettings.Default.DefaultFontColor_Unchanged)
+        Assert.Equal("SNL.ico", DatabaseAppX.My.MySettings.Default.AppIcon)
         DatabaseAppX.My.MySettings.Default.Reset()
         StartupX.Close()
     End Sub

@@ -181,7 +181,8 @@ Partial Public MustInherit Class ChildformX
         Try
             Dim FilePathX As String
             Dim TextBoxX As TextBox = CType(Me.Controls("txtPreviewImagePath"), TextBox)
-            Dim RegexMatchString As String = "(?<Path>\w+(\W|\w)+\\)(?<FileName>\w+(\W|\w)+)(?<Dash>-)(?<Count>\d+)(?<Dot>.)(?<Suffix>(Jpg|jpg|JPG|BMP|Bmp|bmp))"
+            ' The folder may end in either separator, and start with one, so Mono's paths parse too.
+            Dim RegexMatchString As String = "(?<Path>\W?\w+(\W|\w)+[\\/])(?<FileName>\w+(\W|\w)+)(?<Dash>-)(?<Count>\d+)(?<Dot>.)(?<Suffix>(Jpg|jpg|JPG|BMP|Bmp|bmp))"
             Dim RegexX As New Regex(RegexMatchString, RegexOptions.None)
             If Not String.IsNullOrEmpty(TextBoxX.Text) Then
                 ' Tag holds the image currently shown, and the text box text is never changed by

@@ -753,6 +753,8 @@ Public Class FormControl
                 End Try
                 .EnableHeadersVisualStyles = False
                 .ForeColor = ConfigFile.Application.UnchangedRecordColor
+                ' Mono's cells do not take the grid's ForeColor.
+                .DefaultCellStyle.ForeColor = ConfigFile.Application.UnchangedRecordColor
                 .GridColor = Color.Black
                 .MultiSelect = False
                 .ShowEditingIcon = False

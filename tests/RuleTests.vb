@@ -44,7 +44,34 @@ Public Class RuleTests
         Assert.Equal(ConfigFile.Application.AppPath, ConfigFile.Connection.Path)
         Assert.Equal(ConfigFile.Application.AppPath & "Info/MetaSchema.Txt", ConfigFile.Application.MetaSchemaFileName)
         Assert.Equal(ConfigFile.Application.BackgroundPath & "Blank.Bmp", ConfigFile.Application.StartUpImage)
+        ' The program's own folder is stored as the empty setting, which stands for it.
+        IO.File.Copy(FolderX & "SNL.mdb", ConfigFile.Application.AppPath & "SNL.mdb", True)
+        DatabaseAppX.My.MySettings.Default.DatabasePath = FolderX
+        ConfigFile.Connection.Path = ConfigFile.Application.AppPath
+        Assert.Equal("", DatabaseAppX.My.MySettings.Default.DatabasePath)
+        IO.File.Delete(ConfigFile.Application.AppPath & "SNL.mdb")
         DatabaseAppX.My.MySettings.Default.Reset()
+    End Sub
+
+    <Fact>
+    Public Sub StartWithoutDatabaseStillMakesInfoAndXmlFolders()
+        NewDatabaseX()
+        IO.Directory.Delete(ConfigFile.Application.InfoPath, True)
+        IO.Directory.Delete(ConfigFile.Application.XmlPath, True)
+        DatabaseAppX.My.MySettings.Default.DatabasePath = IO.Path.GetTempPath() & "NoSNLHere/"
+        DatabaseAppX.My.MyProject.Forms.Startup = Nothing
+        ' The start's error box, then the Startup, are closed as their user closes them.
+        Dim TimerX As New Timer With {.Interval = 1000}
+        AddHandler TimerX.Tick, Sub()
+                                    For Each FormX As Form In Application.OpenForms.Cast(Of Form).ToList
+                                        FormX.Close()
+                                    Next
+                                End Sub
+        TimerX.Start()
+        Main.Main()
+        TimerX.Dispose()
+        Assert.True(IO.Directory.Exists(ConfigFile.Application.InfoPath))
+        Assert.True(IO.Directory.Exists(ConfigFile.Application.XmlPath))
     End Sub
 
     <Fact>

@@ -26,6 +26,23 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub GetDatabaseRebuildsTheTableForms()
+        Dim OtherX As String = NewDatabaseX("UPDATE GuestList SET Host = 'Paul Simon';")
+        Dim StartupX As Startup = NewStartupX()
+        ClickX(StartupX, "btnShowTable")
+        Dim OldGuestX As GuestForm = Main.frmGuest
+        AnswerFileDialogX(OtherX & "SNL.mdb")
+        MenuClickX(StartupX, "Database", "Get Database")
+        Assert.Equal(OtherX, ConfigFile.Connection.Path)
+        Assert.True(OldGuestX.IsDisposed)
+        ClickX(StartupX, "btnShowTable")
+        Assert.Equal("Paul Simon", Main.frmGuest.Controls("txtHost").Text)
+        Assert.Equal(1, Main.frmGuest.NavX.TotalRecords)
+        Main.frmGuest.Dispose()
+        StartupX.Close()
+    End Sub
+
+    <Fact>
     Public Sub NavigatorWalksTablesAndShowTableOpensForms()
         Dim StartupX As Startup = NewStartupX()
         Assert.Equal("Current Selection :  GuestList", StartupX.Controls("lblTableNameX").Text)
@@ -104,17 +121,39 @@ Public Class StartupTests
     <Fact>
     Public Sub ApplyRecoloursAndSavesTheColours()
         Dim StartupX As Startup = NewStartupX()
+        ClickX(StartupX, "btnShowTable")
         MenuClickX(StartupX, "Options", "Grid & Label Color")
         Assert.True(StartupX.Controls("grpColorPicker").Visible)
         CType(StartupX.Controls("grpColorPicker").Controls("radio" & Color.Violet.ToString), RadioButton).Checked = True
         StartupX.btnApplyClick(Nothing, EventArgs.Empty)
         Assert.Equal(Color.Violet, DatabaseAppX.My.MySettings.Default.DefaultFontColor_Unchanged)
         Assert.Equal(Color.Violet, StartupX.Controls("lblTableNameX").ForeColor)
+        Assert.Equal(Color.Violet, Main.frmGuest.gridPrimary.Rows(0).Cells("Host").InheritedStyle.ForeColor)
+        Main.frmGuest.Dispose()
         DatabaseAppX.My.MySettings.Default.Reload()
         Assert.Equal(Color.Violet, DatabaseAppX.My.MySettings.Default.DefaultFontColor_Unchanged)
         Assert.Equal("SNL.ico", DatabaseAppX.My.MySettings.Default.AppIcon)
         DatabaseAppX.My.MySettings.Default.Reset()
         StartupX.Close()
+    End Sub
+
+    <Fact>
+    Public Sub BackgroundImageChangesOnlyTheTableForms()
+        Dim StartupX As Startup = NewStartupX()
+        ClickX(StartupX, "btnShowTable")
+        Dim ImageX As String = ConfigFile.Application.BackgroundPath & "Other.Bmp"
+        Using BitmapX As New Bitmap(4, 4)
+            BitmapX.Save(ImageX)
+        End Using
+        AnswerFileDialogX(ImageX)
+        MenuClickX(StartupX, "Options", "Background Image")
+        Assert.Equal(ImageX, ConfigFile.Application.BackImage)
+        Assert.NotNull(Main.frmGuest.BackgroundImage)
+        Assert.Null(StartupX.BackgroundImage)
+        DatabaseAppX.My.MySettings.Default.Reset()
+        Main.frmGuest.Dispose()
+        StartupX.Close()
+        IO.File.Delete(ImageX)
     End Sub
 
     <Fact>

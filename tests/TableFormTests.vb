@@ -69,6 +69,44 @@ Public Class TableFormTests
     End Sub
 
     <Fact>
+    Public Sub NavigatorMoveDuringAddKeepsTheEntry()
+        Dim FormX As GuestForm = BuildFormX(Of GuestForm)(SecondGuestX)
+        ClickX(FormX, "btnAdd")
+        FormX.Controls("mskShowDate").Text = "10/25/1975"
+        FormX.Controls("txtHost").Text = "Rob Reiner"
+        FormX.Controls("txtMusicalGuest").Text = "Janis Ian"
+        CType(FormX.NavX.Controls("btnNextX"), Button).PerformClick()
+        Assert.Equal("Rob Reiner", FormX.Controls("txtHost").Text)
+        ClickX(FormX, "btnSave")
+        Assert.Equal("Rob Reiner", ReadBackX("SELECT Host FROM GuestList WHERE GuestListID = 3"))
+        Assert.Equal("Paul Simon", ReadBackX("SELECT Host FROM GuestList WHERE GuestListID = 2"))
+        FormX.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub WorkerLeavesOpenGridsPainting()
+        Dim ErrorsX As New List(Of Exception)
+        Dim HandlerX As Threading.ThreadExceptionEventHandler = Sub(SenderX, EX) ErrorsX.Add(EX.Exception)
+        AddHandler Application.ThreadException, HandlerX
+        Main.frmGuest = BuildFormX(Of GuestForm)( _
+            "WITH RECURSIVE n(i) AS (SELECT 2 UNION ALL SELECT i + 1 FROM n WHERE i < 400) INSERT INTO GuestList SELECT i, '1976-01-01 00:00:00', 'Host ' || i, 'Guest ' || i, NULL, 0, 0, 0 FROM n;" & _
+            "WITH RECURSIVE n(i) AS (SELECT 2 UNION ALL SELECT i + 1 FROM n WHERE i < 1500) INSERT INTO SketchList SELECT i, 1 + i % 400, 'Sketch ' || i, NULL, 5, 'Tape 1', NULL, 1, 1, 1, 0, 0, 0, 0, 0, NULL FROM n;")
+        For i As Integer = 1 To 3
+            Main.frmSketch = New SketchForm
+            Main.frmSketch.BuildForm()
+            ClickX(Main.frmGuest, "btnEdit")
+            TypeX(Main.frmGuest, "txtHost", "Host " & i)
+            ClickX(Main.frmGuest, "btnSave")
+            Assert.Equal(Main.SNLDataSet.Tables("GuestList").DefaultView.Count, Main.frmGuest.gridPrimary.Rows.Count)
+            Assert.Equal(Main.SNLDataSet.Tables("SketchList").DefaultView.Count, Main.frmSketch.gridPrimary.Rows.Count)
+            Main.frmSketch.Dispose()
+        Next
+        RemoveHandler Application.ThreadException, HandlerX
+        Assert.Empty(ErrorsX)
+        Main.frmGuest.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub SketchAddTakesParentFromGridClick()
         Dim FormX As SketchForm = BuildFormX(Of SketchForm)()
         ClickX(FormX, "btnAdd")
@@ -195,6 +233,38 @@ Public Class TableFormTests
         ClickX(FormX, "btnSave")
         Assert.Equal(2L, ReadBackX("SELECT OriginID FROM SketchList WHERE SketchListID = 1"))
         FormX.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub SketchEditSavesTheRecordsOwnListKeys()
+        Dim FormX As SketchForm = BuildFormX(Of SketchForm)("INSERT INTO SketchList VALUES (2, 1, 'Goodnights', NULL, 2, 'Tape 1', NULL, 3, 3, 4, 1, 0, 0, 0, 0, NULL);")
+        FormX.NavX.CurrentIndex = Enumerable.Range(0, 2).First(Function(i) CInt(Main.SNLDataSet.Tables("SketchList").DefaultView(i)("SketchListID")) = 2)
+        Assert.Equal("Syndication", FormX.Controls("txtOrigin").Text)
+        ClickX(FormX, "btnEdit")
+        TypeX(FormX, "txtLength", "3")
+        ClickX(FormX, "btnSave")
+        Assert.Equal(3L, ReadBackX("SELECT Length FROM SketchList WHERE SketchListID = 2"))
+        Assert.Equal("3 3 4", ReadBackX("SELECT OriginID || ' ' || FormatID || ' ' || TypeID FROM SketchList WHERE SketchListID = 2"))
+        FormX.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub BrowseThenNextImageShowsTheChosenSet()
+        Dim FormX As SketchForm = BuildFormX(Of SketchForm)("UPDATE SketchList SET PreviewImagePath = 'Set-1.jpg';")
+        IO.Directory.CreateDirectory(ConfigFile.Application.ImagePath)
+        For Each NameX As String In New String() {"Set-1.jpg", "Set-2.jpg", "Other-1.jpg", "Other-2.jpg"}
+            Using BitmapX As New Bitmap(4, 3)
+                BitmapX.Save(ConfigFile.Application.ImagePath & NameX, Imaging.ImageFormat.Jpeg)
+            End Using
+        Next
+        ClickX(FormX, "btnEdit")
+        AnswerFileDialogX(ConfigFile.Application.ImagePath & "Other-1.jpg")
+        ClickX(FormX, "btnBrowse")
+        Assert.Equal("Other-1.jpg", FormX.Controls("txtPreviewImagePath").Text)
+        ClickX(FormX, "btnPreview")
+        Assert.Equal("Other-2.jpg", FormX.Controls("txtPreviewImagePath").Tag)
+        FormX.Dispose()
+        IO.Directory.Delete(ConfigFile.Application.ImagePath, True)
     End Sub
 
     <Fact>

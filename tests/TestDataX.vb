@@ -67,4 +67,18 @@ Public Module TestDataX
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' Answers the next file dialog as its user does: types the file's full name and presses Open.
+    ''' </summary>
+    Public Sub AnswerFileDialogX(ByVal FileX As String)
+        Dim TimerX As New Timer With {.Interval = 1000}
+        AddHandler TimerX.Tick, Sub()
+                                    TimerX.Stop()
+                                    Dim DialogX As Form = Application.OpenForms.Cast(Of Form).Last
+                                    DialogX.Controls.OfType(Of ComboBox).First(Function(BoxX) BoxX.DropDownStyle = ComboBoxStyle.DropDown).Text = FileX
+                                    DialogX.AcceptButton.PerformClick()
+                                End Sub
+        TimerX.Start()
+    End Sub
+
 End Module

@@ -92,6 +92,19 @@ Module AppThreads
 
     End Sub
 
+    ''' <summary>
+    ''' The worker changes the tables that the open table forms' grids are bound to, so their bindings
+    ''' hear nothing from its thread while it runs and show the tables as they are once it has finished.
+    ''' </summary>
+    Sub HoldBindings(ByVal HoldX As Boolean)
+        For Each formX As ParentFormX In New ParentFormX() {Main.frmGuest, Main.frmSketch, Main.frmUnknownShow, Main.frmUnknownSketches}
+            If Not formX Is Nothing AndAlso Not formX.IsDisposed Then
+                formX.bindPrimary.RaiseListChangedEvents = Not HoldX
+                If Not HoldX Then formX.bindPrimary.ResetBindings(False)
+            End If
+        Next
+    End Sub
+
     Sub ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles workerX.ProgressChanged
 
         Try
@@ -123,6 +136,7 @@ Module AppThreads
 
         Try
 
+            HoldBindings(False)
             If My.Forms.Startup IsNot Nothing Then
                 If Not (My.Forms.Startup.Disposing Or My.Forms.Startup.IsDisposed) Then
                     If e.Error IsNot Nothing Then

@@ -145,6 +145,7 @@ Public Class ButtonControl
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReorderKeys
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkUpdateDatabase
             AddHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkUpdateDatabase
+            AppThreads.HoldBindings(True)
             AppThreads.workerX.RunWorkerAsync(ArgsX)
             While AppThreads.workerX.IsBusy
                 Application.DoEvents()

@@ -134,6 +134,8 @@ Partial Public MustInherit Class ChildformX
                         If Not (ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.Add Or ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.AddWithUnCommittedChanges) Then
                             ControlInputs.EditDetected(CType(Me.Controls("txtPreviewImagePath"), TextBox), New EventArgs)
                         End If 'ButtonStateX = ButtonState.Add
+                        ' Next Image cycles from the Tag, so it follows the chosen image once the edit is recorded.
+                        Me.Controls("txtPreviewImagePath").Tag = Me.Controls("txtPreviewImagePath").Text
                     End If 'HandlePreviewImage
                 Else
                     MsgX.Show("Preview images must be located within Preview folder.", MessageBoxIcon.Information)

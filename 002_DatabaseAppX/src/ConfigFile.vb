@@ -47,10 +47,10 @@ Public Class ConfigFile
             Set(ByVal Value As String)
                 ' AndAlso stops at the first failing check, so a missing folder is rejected
                 ' without a connection attempt or an error message. A folder equal to AppPath is
-                ' never stored, because an empty setting already stands for it. A rejected value
+                ' stored as the empty setting, which stands for it. A rejected value
                 ' leaves the old setting in place and reports nothing to the caller.
-                If IO.Directory.Exists(Value) AndAlso Value <> ConfigFile.Application.AppPath AndAlso TestConnection(Value) Then
-                    My.Settings.DatabasePath = Value
+                If IO.Directory.Exists(Value) AndAlso TestConnection(Value) Then
+                    My.Settings.DatabasePath = If(Value = ConfigFile.Application.AppPath, String.Empty, Value)
                     My.Settings.Save()
                 End If
             End Set

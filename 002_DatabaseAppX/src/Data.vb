@@ -420,7 +420,7 @@ Public Class Data
 
                     datarowx(constraintx.KeyName) = _
                         FindForeignKey(SNLDataSet.Tables(constraintx.Table), _
-                        CStr(CType(formX.Controls("lst" & constraintx.Name), ListBox).SelectedValue), _
+                        formX.Controls("txt" & constraintx.Name).Text, _
                         constraintx.Name, constraintx.KeyName)
 
                 Else
@@ -549,7 +549,7 @@ Public Class Data
                     End If
                     tableX.DefaultView(RowX)(constraintx.KeyName) = _
                         FindForeignKey(SNLDataSet.Tables(constraintx.Table), _
-                        CStr(CType(formX.Controls("lst" & constraintx.Name), ListBox).SelectedValue), _
+                        formX.Controls("txt" & constraintx.Name).Text, _
                         constraintx.Name, constraintx.KeyName)
 
                 End If

@@ -274,6 +274,8 @@ Public Class FormControl
 
                         Else
                             cntrl.ForeColor = ConfigFile.Application.UnchangedRecordColor
+                            ' Mono's cells do not take the grid's ForeColor.
+                            If TypeOf cntrl Is DataGridView Then CType(cntrl, DataGridView).DefaultCellStyle.ForeColor = ConfigFile.Application.UnchangedRecordColor
                         End If
                     End If
 

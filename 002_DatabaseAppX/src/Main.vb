@@ -77,15 +77,15 @@ Module Main
 
                 ' Every path opens Startup. A failed connection or schema read only sets
                 ' DatabaseMissing, so the window still appears.
+                ' This runs before GetSchemaCollection, so the old schema files are archived
+                ' before the schema is read; the folders are made whatever the connection test
+                ' gives, since a database chosen later writes there too.
+                ResetInfoFolders(ConfigFile.Application.OleDBSchemaFileName, _
+                                                ConfigFile.Application.MetaSchemaFileName, _
+                                                ConfigFile.Application.DbConstraintsFileName)
                 If ConfigFile.Connection.TestConnection(Nothing) Then
 
                     SNLDataSet.EnforceConstraints = True
-
-                    ' This runs before GetSchemaCollection, so the old schema files are archived
-                    ' before the schema is read.
-                    ResetInfoFolders(ConfigFile.Application.OleDBSchemaFileName, _
-                                                    ConfigFile.Application.MetaSchemaFileName, _
-                                                    ConfigFile.Application.DbConstraintsFileName)
 
                     If DataValidation.GetSchemaCollection(ConfigFile.Connection.ConnectionString, SNLDataSet) Then
                         Startup.DatabaseMissing = False

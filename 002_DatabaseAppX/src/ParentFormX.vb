@@ -150,6 +150,7 @@ Partial Public MustInherit Class ParentFormX
             RemoveHandler workerX.DoWork, AddressOf DoWorkReorderKeys
             RemoveHandler workerX.DoWork, AddressOf DoWorkGetTables
             AddHandler workerX.DoWork, AddressOf DoWorkGetTables
+            HoldBindings(True)
             workerX.RunWorkerAsync(argumentList)
 
             ' Wait for database table schema to load
@@ -329,8 +330,8 @@ Partial Public MustInherit Class ParentFormX
             ErrMsgX(ex, "", True)
         Finally
             ' The controls are repopulated in Finally, so they are refreshed even when moving the
-            ' position fails.
-            PopulateControls()
+            ' position fails. An Add in progress keeps its entry, as in ChildformX.
+            If Not (ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.Add Or ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.AddWithUnCommittedChanges) Then PopulateControls()
         End Try
     End Sub
 

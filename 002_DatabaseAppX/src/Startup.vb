@@ -185,7 +185,7 @@ Partial Public Class Startup
             Me.Visible = True
             ' The background image waits for the timer, whose interval comes from
             ' BackgroundLoadDelay, so the form appears first.
-            If ConfigFile.Application.BackImage <> ConfigFile.Application.BackgroundPath & My.Settings.BlankImage Then
+            If ConfigFile.Application.StartUpImage <> ConfigFile.Application.BackgroundPath & My.Settings.BlankImage Then
                 timerX.Interval = CInt(My.Settings.BackgroundLoadDelay)
                 timerX.Start()
             End If
@@ -241,6 +241,7 @@ Partial Public Class Startup
                 ' changed.
                 If BrowseDatabasesDialogX.FileName <> ConfigFile.Connection.FullName Then
                     ConfigFile.Connection.Path = FormControl.ReturnPath(BrowseDatabasesDialogX)
+                    DisposeTableForms()
                     If DataValidation.GetSchemaCollection(ConfigFile.Connection.ConnectionString, Main.SNLDataSet) Then
                         FormControl.SetStatusMessage(statlblX, "Database changed.")
                         DatabaseMissing = False
@@ -320,6 +321,7 @@ Partial Public Class Startup
                     File.Delete(ConfigFile.Connection.FullName)
                     File.Copy(RestoreFileDialogX.FileName, ConfigFile.Connection.FullName)
                     FormControl.SetStatusMessage(statlblX, "Restore complete.")
+                    DisposeTableForms()
                     If DataValidation.GetSchemaCollection(ConfigFile.Connection.ConnectionString, Main.SNLDataSet) Then
                         DatabaseMissing = False
                         HandleDatabase()
@@ -430,9 +432,11 @@ Partial Public Class Startup
                     End If
                 Else
                     ConfigFile.Application.BackImage = FileDialogX.SafeFileName
-                    MsgBox("1")
                     For Each frmX As Form In Application.OpenForms
-                        If TypeOf frmX Is ParentFormX AndAlso ConfigFile.Application.BackImage = ConfigFile.Application.BackgroundPath & My.Settings.BlankImage Then
+                        ' Only the table forms take this image; the Startup keeps its own.
+                        If Not TypeOf frmX Is ParentFormX Then
+                            Continue For
+                        ElseIf ConfigFile.Application.BackImage = ConfigFile.Application.BackgroundPath & My.Settings.BlankImage Then
                             frmX.BackgroundImage = Nothing
                         Else
                             frmX.BackgroundImage = Image.FromFile(ConfigFile.Application.BackImage)
@@ -661,6 +665,7 @@ Partial Public Class Startup
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReorderKeys
             AddHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReorderKeys
+            AppThreads.HoldBindings(True)
             AppThreads.workerX.RunWorkerAsync(UpdateKeysParameters)
             ' BackgroundWorker clears IsBusy only when its completion is posted back to this UI
             ' thread, so Application.DoEvents is what lets these loops end. A plain busy wait here
@@ -700,6 +705,7 @@ Partial Public Class Startup
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkReportCompleteSchema
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
             AddHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
+            AppThreads.HoldBindings(True)
             AppThreads.workerX.RunWorkerAsync(SearchList)
             While AppThreads.workerX.IsBusy
                 Application.DoEvents()
@@ -889,6 +895,22 @@ Partial Public Class Startup
         End If
         If Not Main.SNLDataSet Is Nothing Then Main.SNLDataSet.Dispose()
         Me.Close()
+    End Sub
+    ''' <summary>
+    ''' The schema re-read empties the tables the table forms are built on, so they and their search
+    ''' boxes go (a closed table form is only hidden) and Show Table builds them anew.
+    ''' </summary>
+    Sub DisposeTableForms()
+        For Each formX As ParentFormX In New ParentFormX() {Main.frmGuest, Main.frmSketch, Main.frmUnknownShow, Main.frmUnknownSketches}
+            If Not formX Is Nothing Then
+                If Not formX.SearchTable Is Nothing Then formX.SearchTable.Dispose()
+                formX.Dispose()
+            End If
+        Next
+        Main.frmGuest = Nothing
+        Main.frmSketch = Nothing
+        Main.frmUnknownShow = Nothing
+        Main.frmUnknownSketches = Nothing
     End Sub
     Sub HandleStartUpClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
         Try

@@ -75,14 +75,14 @@ Module Main
             ' other copy is running.
             If procList.Length = 0 Or procList.Length = 1 Then
 
-                ' Every path opens Startup. A failed connection or schema read only sets
-                ' DatabaseMissing, so the window still appears.
                 ' This runs before GetSchemaCollection, so the old schema files are archived
                 ' before the schema is read; the folders are made whatever the connection test
                 ' gives, since a database chosen later writes there too.
                 ResetInfoFolders(ConfigFile.Application.OleDBSchemaFileName, _
                                                 ConfigFile.Application.MetaSchemaFileName, _
                                                 ConfigFile.Application.DbConstraintsFileName)
+                ' Every path opens Startup. A failed connection or schema read only sets
+                ' DatabaseMissing, so the window still appears.
                 If ConfigFile.Connection.TestConnection(Nothing) Then
 
                     SNLDataSet.EnforceConstraints = True

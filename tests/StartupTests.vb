@@ -95,6 +95,32 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub RestoreReplacesTheFileOnlyAfterItsBackup()
+        Dim OtherX As String = NewDatabaseX("UPDATE GuestList SET Host = 'Paul Simon';")
+        Dim StartupX As Startup = NewStartupX()
+        Dim CopyX As String = ConfigFile.Connection.Path & "SNL - restore.mdb"
+        IO.File.Copy(OtherX & "SNL.mdb", CopyX)
+        ' Backups already made in each of the next seconds refuse the backup that Restore makes.
+        Dim BlockersX As New List(Of String)
+        For i As Integer = 0 To 15
+            BlockersX.Add(ConfigFile.Connection.Path & "SNL - " & Date.Now.AddSeconds(i).ToString.Replace("/", "-").Replace(":", "-") & ".mdb")
+            IO.File.WriteAllText(BlockersX(i), "")
+        Next
+        AnswerFileDialogX(CopyX)
+        MenuClickX(StartupX, "Database", "Restore")
+        Assert.Contains("Restore error.", StartupX.statlblX.Text)
+        Assert.Equal("George Carlin", ReadBackX("SELECT Host FROM GuestList WHERE GuestListID = 1"))
+        For Each BlockerX As String In BlockersX
+            IO.File.Delete(BlockerX)
+        Next
+        AnswerFileDialogX(CopyX)
+        MenuClickX(StartupX, "Database", "Restore")
+        Assert.Equal("Paul Simon", ReadBackX("SELECT Host FROM GuestList WHERE GuestListID = 1"))
+        Assert.Single(IO.Directory.GetFiles(ConfigFile.Connection.Path, "SNL - *-*.mdb"))
+        StartupX.Close()
+    End Sub
+
+    <Fact>
     Public Sub ReportSchemaWritesTheInfoReports()
         Dim StartupX As Startup = NewStartupX()
         MenuClickX(StartupX, "Reports", "Report Schema")
@@ -164,6 +190,11 @@ Public Class StartupTests
             Assert.True(StartupX.PasswordPanelX.Visible)
             StartupX.PasswordPanelX.Controls("txtPassword").Text = "guess" & i
             StartupX.btnSubmitClick(Nothing, EventArgs.Empty)
+            ' Cancelling and reopening the panel keeps the count.
+            If i = 2 Then
+                StartupX.btnCancelClick(Nothing, EventArgs.Empty)
+                MenuClickX(StartupX, "Options", "Database Key Reorder")
+            End If
         Next
         Assert.Equal(3, CInt(StartupX.PasswordAttempts))
         Assert.False(StartupX.PasswordPanelX.Visible)

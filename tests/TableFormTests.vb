@@ -148,6 +148,19 @@ Public Class TableFormTests
         ClickX(FormX, "btnSave")
         Assert.Equal(1L, ReadBackX("SELECT COUNT(*) FROM GuestList"))
         Assert.Equal(1, FormX.NavX.TotalRecords)
+        ' The last row, edited and then deleted, counts once and leaves an empty grid.
+        Dim ErrorsX As New IO.StringWriter, OldErrorX As IO.TextWriter = Console.Error
+        Console.SetError(ErrorsX)
+        Try
+            ClickX(FormX, "btnEdit")
+            TypeX(FormX, "txtHost", "Paul Simon")
+            ClickX(FormX, "btnDelete")
+            ClickX(FormX, "btnSave")
+        Finally
+            Console.SetError(OldErrorX)
+        End Try
+        Assert.Equal(0L, ReadBackX("SELECT COUNT(*) FROM GuestList"))
+        Assert.Equal("", ErrorsX.ToString)
         FormX.Dispose()
     End Sub
 
@@ -214,6 +227,7 @@ Public Class TableFormTests
     <Fact>
     Public Sub SketchGridSwitchSortAndListClick()
         Dim FormX As SketchForm = BuildFormX(Of SketchForm)()
+        Assert.False(FormX.Controls("lstFormat").Visible)
         ClickX(FormX, "btnGrid")
         Assert.True(FormX.gridSecondary.Visible)
         Assert.Equal("Go To Child", FormX.Controls("btnGrid").Text)
@@ -271,6 +285,7 @@ Public Class TableFormTests
     Public Sub UnknownShowListToggleAndClick()
         Dim FormX As UnknownShowForm = BuildFormX(Of UnknownShowForm)()
         Assert.Equal("Rerun", FormX.Controls("txtOrigin").Text)
+        Assert.False(FormX.Controls("lstFormat").Visible)
         ClickX(FormX, "btnList")
         Assert.True(FormX.Controls("lstFormat").Visible)
         ClickX(FormX, "btnList")
@@ -281,6 +296,24 @@ Public Class TableFormTests
         CType(FormX.Controls("lstOrigin"), ListBox).SelectedIndex = 2
         FormX.HandleListBoxButtonClick(FormX.Controls("lstOrigin"), EventArgs.Empty)
         Assert.Equal("Syndication", FormX.Controls("txtOrigin").Text)
+        ClickX(FormX, "btnList")
+        CType(FormX.Controls("lstFormat"), ListBox).SelectedIndex = 2
+        FormX.HandleListBoxButtonClick(FormX.Controls("lstFormat"), EventArgs.Empty)
+        Assert.Equal("DVD", FormX.Controls("txtFormat").Text)
+        ClickX(FormX, "btnSave")
+        Assert.Equal("3 3", ReadBackX("SELECT OriginID || ' ' || FormatID FROM UnknownShow WHERE UnknownShowID = 1"))
+        FormX.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ListValueThatCannotBeLocatedIsRefused()
+        Dim FormX As UnknownShowForm = BuildFormX(Of UnknownShowForm)("UPDATE UnknownShow SET FormatID = NULL; DELETE FROM MediaFormat;")
+        ClickX(FormX, "btnEdit")
+        TypeX(FormX, "txtShowTitle", "Labelled Tape")
+        ClickX(FormX, "btnSave")
+        Assert.Equal(ButtonControl.ButtonCollectionState.UnCommittedChanges, FormX.ControlButtons.ButtonStateX)
+        Assert.Equal("Unmarked Tape", ReadBackX("SELECT ShowTitle FROM UnknownShow WHERE UnknownShowID = 1"))
+        Assert.Equal(DBNull.Value, ReadBackX("SELECT FormatID FROM UnknownShow WHERE UnknownShowID = 1"))
         FormX.Dispose()
     End Sub
 

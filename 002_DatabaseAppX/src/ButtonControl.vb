@@ -104,6 +104,8 @@ Public Class ButtonControl
             Dim formX As ParentFormX = CType(CType(sender, Control).FindForm, ParentFormX)
             If Not formX.TableStateX.DeletedRowList.Contains(CUInt(formX.NavX.CurrentIndex)) Then
                 formX.TableStateX.DeletedRowList.Add(CUInt(formX.NavX.CurrentIndex))
+                ' An edited row that is then deleted counts once, as deleted.
+                formX.TableStateX.ModifiedRowList.Remove(CUInt(formX.NavX.CurrentIndex))
                 formX.gridPrimary.Rows(formX.NavX.CurrentIndex).DefaultCellStyle.ForeColor = ConfigFile.Application.DeletedRecordColor
             End If
             ButtonStateX = ButtonCollectionState.UnCommittedChanges

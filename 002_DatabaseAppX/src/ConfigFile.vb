@@ -24,6 +24,8 @@ Public Class ConfigFile
                 Dim DB As New OleDb.OleDbConnection(My.Settings.ConnStartString & PathX & My.Settings.DatabaseName & My.Settings.ConnEndString)
                 With DB
                     .Open()
+                    ' Only the open is tested; the connection is not kept.
+                    .Close()
                 End With
                 Return True
             Catch ex As Exception
@@ -413,6 +415,8 @@ Public Class ConfigFile
             Try
                 Dim x As Image
                 x = Image.FromFile(FileNameX)
+                ' Image.FromFile holds the file until the image is disposed.
+                x.Dispose()
                 Return True
             Catch ex As Exception
                 Return False
@@ -426,6 +430,7 @@ Public Class ConfigFile
         Public Shared Function ValidIcon(ByVal FileNameX As String) As Boolean
             Try
                 Dim x As New Icon(FileNameX)
+                x.Dispose()
                 Return True
             Catch ex As Exception
                 Return False

@@ -319,8 +319,9 @@ Public Class Data
                 ErrMsgX(ex, "Transaction error has ocurred and unable to correct.", True)
             Else
                 ' Both the database and the local table are returned to their last saved state.
-                ' The user's unsaved edits in this table are discarded.
-                trx.Rollback()
+                ' The user's unsaved edits in this table are discarded. End Using has already
+                ' closed the connection, and closing it rolled the transaction back.
+                If DbConnection.State = ConnectionState.Open Then trx.Rollback()
                 datasetX.Tables(TableNameX).RejectChanges()
                 ErrMsgX(ex, "Transaction error has ocurred and no changes have been made.", True)
             End If
@@ -542,7 +543,7 @@ Public Class Data
 
                     'every row of a table must
                     'have a value if it is a key.
-                    If String.IsNullOrEmpty(tableX.Rows(RowX)(constraintx.KeyName).ToString) Then
+                    If String.IsNullOrEmpty(tableX.DefaultView(RowX)(constraintx.KeyName).ToString) Then
                         Throw New System.Exception( _
                             "Local data table has unexpected null value!")
 
@@ -579,12 +580,12 @@ Public Class Data
         'Kind of provided table, value and valuelistcolumnname
         'Then gets the keycolumname value from the matched row
         'and returns it as a uinteger value
-        Dim i As UInteger
+        Dim i As Integer
 
         Try
             'Check to see if the value to be controlled is a foreign key value 
             'by setting the corresponding foreign key value to the foreign id or uinteger
-            For i = 0 To tableX.Rows.Count - 1
+            For i = 0 To tableX.DefaultView.Count - 1
                 'cycle through all rows until we find a match
                 If ValueX = tableX.DefaultView(CType(i, Integer))(ValueXColumnName).ToString Then
                     'extract the foreign key value

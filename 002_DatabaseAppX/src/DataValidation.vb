@@ -573,8 +573,8 @@ Public Class DataValidation
         Dim ForeignMsgX As String = " value is foreign key and cannot be located in parent table."
         ' True means the column was handled here as a key: primary, foreign, or a list-box
         ' comparison column absent from tableX. The caller then skips the date and text checks.
-        ' Any exception, including a repeated key in ErrorListX.Add, returns whatever value was
-        ' set so far.
+        ' Any exception is listed as this field's error, so the row is refused, and returns
+        ' whatever value was set so far.
         ValidateKeys = False  'Init
 
         Try
@@ -619,8 +619,7 @@ Public Class DataValidation
                     If CompareKeyX <> 0 AndAlso IsColumnPrimaryKey(Main.SNLDataSet.Tables.Item(CompareTableX), _
                                                                     ConstraintX.KeyName) = False Then
                         formX.ErrorProviderX.SetError(controlX, "Table key mismatch comparison failed!")
-                        ' The handler below catches this and returns True, so a key mismatch shows
-                        ' only on the error provider and never reaches ErrorListX.
+                        ' The handler below lists this as the field's error.
                         Throw New Exception("Table key mismatch comparison failed!")
                     ElseIf CompareKeyX = 0 Then
                         'add to error reporting
@@ -633,6 +632,7 @@ Public Class DataValidation
             Return ValidateKeys
 
         Catch ex As Exception
+            ErrorListX(ConstraintX.Name) = " " & ex.Message
             Return ValidateKeys
         End Try
 

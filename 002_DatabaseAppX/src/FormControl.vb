@@ -214,7 +214,7 @@ Public Class FormControl
 
     Public Shared Sub HandleSystemColorChange()
         Try
-            Dim ff As Form, cntrl As Control, mitem As ToolStripMenuItem, subitem As ToolStripMenuItem, statuslabel As Object
+            Dim ff As Form, cntrl As Control, mitem As ToolStripMenuItem, subitem As ToolStripItem, statuslabel As Object
 
             For Each ff In System.Windows.Forms.Application.OpenForms
 
@@ -826,7 +826,7 @@ Public Class FormControl
         'changes all grid text colors to the Unchanged record color to signify an Unchanged record
         Try
             Dim ColorChangeStopwatch As Long = Stopwatch.GetTimestamp
-            For i As UInteger = 0 To gridX.Rows.Count - 1
+            For i As Integer = 0 To gridX.Rows.Count - 1
                 gridX.Rows(CInt(i)).DefaultCellStyle.ForeColor = ConfigFile.Application.UnchangedRecordColor
             Next
         Catch ex As IndexOutOfRangeException

@@ -196,6 +196,8 @@ Public Class InputControl
                             PictureBoxX.Size = New Size(TwoX * Main.FormResizeRatioX, OneX * Main.FormResizeRatioY)
                         End If
                     End If
+                    ' Only its size was needed; LoadAsync reads the file again.
+                    ImageX.Dispose()
                     PictureBoxX.LoadAsync(ConfigFile.Application.ImagePath & PathX)
                 Else
                     ' A missing file is thrown on purpose so that the catch block shows "Preview
@@ -228,7 +230,7 @@ Public Class InputControl
                 ' fallback itself fails, the function ends without a Return and also yields False.
                 Return Not status
             Catch ex As Exception
-                MessageControl.ErrMsgX(x, "", True)
+                MessageControl.ErrMsgX(ex, "", True)
             End Try
         Finally
 

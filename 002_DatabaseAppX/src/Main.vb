@@ -172,12 +172,12 @@ Module Main
                 ElseIf formX.Name = "Startup" Then
                     formX.StartPosition = FormStartPosition.CenterScreen
                 ElseIf formX.Name = "xfrmSketch" Then
-                    Startup.StartPosition = FormStartPosition.Manual
-                    Startup.Location = New Point(250, 780)
+                    formX.StartPosition = FormStartPosition.Manual
+                    formX.Location = New Point(250, 780)
 
                 ElseIf formX.Name = "xfrmGuest" Then
-                    Startup.StartPosition = FormStartPosition.Manual
-                    Startup.Location = New Point(250, 780)
+                    formX.StartPosition = FormStartPosition.Manual
+                    formX.Location = New Point(250, 780)
                 Else
                     formX.StartPosition = FormStartPosition.CenterScreen
 

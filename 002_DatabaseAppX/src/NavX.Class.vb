@@ -20,6 +20,7 @@ Public Class RenderX
             Dim r_SolidBrush As New SolidBrush(ConfigFile.Application.UnchangedRecordColor)
             e.Graphics.FillRectangle(r_SolidBrush, r_Rect)
             e.Graphics.DrawImage(e.Image, New Point(5, 3))
+            r_SolidBrush.Dispose()
         Catch Except As Exception
             ' Paint errors are reported through ErrMsgX instead of being rethrown, so they
             ' never leave the paint handler.
@@ -39,6 +40,7 @@ Public Class RenderX
                 Dim t_Rect As New Rectangle(0, 0, e.Item.Width, e.Item.Height)
                 Dim t_Solidbrush As New SolidBrush(ConfigFile.Application.UnchangedRecordColor)
                 e.Graphics.FillRectangle(t_Solidbrush, t_Rect)
+                t_Solidbrush.Dispose()
                 e.Item.ForeColor = Color.Black
             Else
                 ' The unselected fill is inset by 1 px on every side. The selected fill covers
@@ -46,6 +48,7 @@ Public Class RenderX
                 e.Graphics.FillRectangle(r_SolidBrush, r_Rect)
                 e.Item.ForeColor = ConfigFile.Application.UnchangedRecordColor
             End If
+            r_SolidBrush.Dispose()
         Catch Except As Exception
             MessageControl.ErrMsgX(Except, "", True)
         End Try
@@ -66,6 +69,8 @@ Public Class RenderX
             ' is drawn over it, leaving a coloured edge.
             e.Graphics.FillRectangle(r_SolidBrush, r_Rect)
             e.Graphics.FillRectangle(r_SolidBrush1, r_Rect1)
+            r_SolidBrush.Dispose()
+            r_SolidBrush1.Dispose()
         Catch Except As Exception
             MessageControl.ErrMsgX(Except, "", True)
         End Try

@@ -81,7 +81,7 @@ Public Class Reporting
             MessageControl.ErrMsgX(ex, "", True)
             Return False
         Catch ex As System.Exception
-            ' Any other exception returns False without showing a message.
+            MessageControl.ErrMsgX(ex, "", True)
             Return False
         Finally
 
@@ -148,7 +148,9 @@ Public Class Reporting
             For Each columnx As DataColumn In tableX.Columns
                 ' Widths are queued in column order. Every row pass must dequeue exactly one width
                 ' per column to stay aligned.
-                WidthQueue.Enqueue(WidestColumnValue(tableX, columnx.ColumnName))
+                ' Values over 45 characters are cut and written 50 wide, so such a column is 50
+                ' wide throughout.
+                WidthQueue.Enqueue(If(WidestColumnValue(tableX, columnx.ColumnName) > 45, CByte(50), WidestColumnValue(tableX, columnx.ColumnName)))
             Next
             ' The queue is cloned for each pass so the original widths stay intact for the header
             ' and for every row.
@@ -228,6 +230,8 @@ Public Class Reporting
                     writerx.WriteLine(itemX.Key.ToString & "  " & itemX.Value.ToString)
                     AppThreads.workerX.ReportProgress(AppThreads.CounterX)
                 Else
+                    ' Closing the writer flushes what was written and closes the file.
+                    writerx.Close()
                     Return False
                 End If
             Next
@@ -273,9 +277,7 @@ Public Class Reporting
                     StreamWriterX.WriteLine()
                 End If
                 StreamWriterX.WriteLine("-----------AllowDBNull----------" & ControlChars.NewLine)
-                ' With an SByte index, a table with more than 128 columns raises
-                ' OverflowException. The handler below catches it.
-                For i As SByte = 0 To .Columns.Count - 1
+                For i As Integer = 0 To .Columns.Count - 1
                     StreamWriterX.WriteLine(.Columns(i).ColumnName.ToString & "   " & .Columns(i).AllowDBNull.ToString & "   ")
                 Next
                 StreamWriterX.WriteLine(BuildRepeatString("="c, 50))
@@ -283,7 +285,7 @@ Public Class Reporting
                 StreamWriterX.WriteLine()
 
                 StreamWriterX.WriteLine("-----------Maxlength----------" & ControlChars.NewLine)
-                For i As SByte = 0 To .Columns.Count - 1
+                For i As Integer = 0 To .Columns.Count - 1
                     StreamWriterX.WriteLine(.Columns(i).ColumnName.ToString & "   " & .Columns(i).MaxLength.ToString & "   ")
                 Next
                 StreamWriterX.WriteLine(BuildRepeatString("="c, 50))
@@ -291,7 +293,7 @@ Public Class Reporting
                 StreamWriterX.WriteLine()
 
                 StreamWriterX.WriteLine("-----------Unique----------" & ControlChars.NewLine)
-                For i As SByte = 0 To .Columns.Count - 1
+                For i As Integer = 0 To .Columns.Count - 1
                     StreamWriterX.WriteLine(.Columns(i).ColumnName.ToString & "   " & .Columns(i).Unique.ToString & "   ")
                 Next
                 StreamWriterX.WriteLine(BuildRepeatString("="c, 50))
@@ -299,7 +301,7 @@ Public Class Reporting
                 StreamWriterX.WriteLine()
 
                 StreamWriterX.WriteLine("-----------DefaultValue----------" & ControlChars.NewLine)
-                For i As SByte = 0 To .Columns.Count - 1
+                For i As Integer = 0 To .Columns.Count - 1
                     ' A column with no default has DBNull as its value, which prints as an empty
                     ' string.
                     StreamWriterX.WriteLine(.Columns(i).ColumnName.ToString & "   " & .Columns(i).DefaultValue.ToString & ControlChars.NewLine)
@@ -309,7 +311,7 @@ Public Class Reporting
                 StreamWriterX.WriteLine()
 
                 StreamWriterX.WriteLine("-----------DataType----------" & ControlChars.NewLine)
-                For i As SByte = 0 To .Columns.Count - 1
+                For i As Integer = 0 To .Columns.Count - 1
                     StreamWriterX.WriteLine(.Columns(i).ColumnName.ToString & "   " & .Columns(i).DataType.Name & ControlChars.NewLine)
                 Next
             End With

@@ -152,9 +152,8 @@ Partial Public Class SearchBoxX
 			Me.StartPosition = FormStartPosition.Manual
 			Me.MinimizeBox = False
 			Me.MaximizeBox = False
-			' This clears the CancelButton set in the constructor, so Escape does not close the
-			' form.
-			Me.CancelButton = Nothing
+			' Escape keeps closing the form through btnClose, as the constructor set.
+			Me.CancelButton = Me.Controls("btnClose")
 			' Places the form right of the owner; an 850-wide owner gives an offset of 850 / 1.7 -
 			' 40 = 460.
 			Me.Location = New System.Drawing.Point(formX.Location.X + formX.Size.Width / 1.7 - 40, formX.Location.Y + 15)
@@ -183,7 +182,7 @@ Partial Public Class SearchBoxX
 			Dim RecordFoundX As Boolean = False
 			' Indexes run over DefaultView, so the hit is a position in the view's sort order,
 			' which is what the navigator receives.
-			While RecordIndexX < TableX.Rows.Count And RecordFoundX = False
+			While RecordIndexX < TableX.DefaultView.Count And RecordFoundX = False
 				For Each ColumnX As String In SearchColumnsChecked
 					If CType(Me.Controls("chkExactMatchOnly"), CheckBox).Checked = True Then
 						If TableX.DefaultView.Item(RecordIndexX)(ColumnX).ToString.ToLower = CriteriaX.ToLower Then RecordFoundX = True
@@ -202,8 +201,9 @@ Partial Public Class SearchBoxX
 				Me.Controls("lblNotFound").Visible = True
 				BlinkingTextTimer.Enabled = True
 				BlinkingTextTimer.Start()
-				' An empty table gives -1 here, which overflows UInt32; the Catch then returns 0.
-				Return TableX.Rows.Count - 1
+				' An empty view gives -1 here, which overflows UInt32; the Catch then keeps the
+				' current record.
+				Return TableX.DefaultView.Count - 1
 			Else
 				Me.Controls("lblNotFound").Visible = False
 				BlinkingTextTimer.Stop()
@@ -213,8 +213,8 @@ Partial Public Class SearchBoxX
 
 		Catch ex As Exception
 			NameSpaceX.MessageControl.ErrMsgX(ex, "", True)
-			' Nothing is 0 for UInt32, so an error moves the navigator to the first record.
-			Return Nothing
+			' An error leaves the navigator on the current record.
+			Return CurrentIndex
 		End Try
 	End Function
 
@@ -229,6 +229,12 @@ Partial Public Class SearchBoxX
 			' Stopping in Finally loads the image once, even when loading fails.
 			TimerX.Stop()
 		End Try
+	End Sub
+
+	' An enabled timer outlives its form, so both stop when the form closes.
+	Private Sub SearchBoxX_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+		BlinkingTextTimer.Stop()
+		TimerX.Stop()
 	End Sub
 
 	'button handler - closes Form

@@ -588,6 +588,7 @@ Partial Public Class SketchForm
             CType(Me.Controls("lstFormat"), ListBox).DataSource = bindMediaFormat
             CType(Me.Controls("lstFormat"), ListBox).DisplayMember = "Format"
             CType(Me.Controls("lstFormat"), ListBox).ValueMember = "Format"
+            Me.Controls("lstFormat").Visible = False
         Catch Exception As System.Exception
             ErrMsgX(Exception)
         End Try

@@ -318,6 +318,8 @@ Partial Public Class Startup
                     ' The file in use is backed up before it is deleted. It is deleted before the
                     ' copy because File.Copy without overwrite throws when the target exists.
                     btnBackupClick(sender, e)
+                    ' A failed backup reports itself in the status; the file in use then stays.
+                    If Not statlblX.Text.Contains("Backup complete.") Then Throw New ApplicationException("Backup failed. No changes made.")
                     File.Delete(ConfigFile.Connection.FullName)
                     File.Copy(RestoreFileDialogX.FileName, ConfigFile.Connection.FullName)
                     FormControl.SetStatusMessage(statlblX, "Restore complete.")
@@ -482,14 +484,14 @@ Partial Public Class Startup
     End Sub
     ''' <summary>
     ''' This handler serves both as Cancel and as the opener of the password panel. When the panel
-    ''' is visible it clears the entry, hides the panel and zeroes the count. When the panel is
-    ''' hidden it shows it only while fewer than three failures are recorded.
+    ''' is visible it clears the entry and hides the panel; the count stays, so closing and
+    ''' reopening the panel does not buy more tries. When the panel is hidden it shows it only
+    ''' while fewer than three failures are recorded.
     ''' </summary>
     Sub btnCancelClick(ByVal sender As Object, ByVal e As EventArgs)
         If Me.Controls("panelPassword").Visible Then
             Me.Controls("panelPassword").Controls("txtPassword").Text = String.Empty
             Me.Controls("panelPassword").Visible = False
-            PasswordAttempts = 0
             Return
         End If
         If PasswordAttempts < 3 Then
@@ -556,9 +558,8 @@ Partial Public Class Startup
             'password lockout after three bad attempts.
             MsgX.Show("Password lockout until application restart.", MessageBoxIcon.Error)
             btnCancelClick(sender, e)
-            ' btnCancelClick above found the panel visible, hid it and reset the count to zero, so
-            ' the count is put back to 3. That keeps the panel from reopening until the
-            ' application restarts.
+            ' btnCancelClick above hid the panel and kept the count at 3, which keeps the panel
+            ' from reopening until the application restarts.
             PasswordAttempts = 3
         End If
         Me.Controls("panelPassword").Controls("txtPassword").Text = String.Empty

@@ -15,8 +15,7 @@ Public Class TableState
         ModifiedRowList = New List(Of UInteger)
         DetachedRowList = New List(Of UInteger)
         TableName = TableNameX
-        ' Snapshot of the navigator's total at construction; later changes there are not seen
-        ' here.
+        ' Snapshot of the navigator's total at construction; DisplayState counts the table anew.
         TotalRecords = formX.NavX.TotalRecords
         mOwnerForm = formX
     End Sub
@@ -61,13 +60,15 @@ Public Class TableState
 
         Dim maxLength As Integer = 0
 
-        ' The "####" format shows no digit for zero, so a zero count prints as nothing after the
-        ' colon.
-        Dim textRowsAdded = "Rows Added         :  " & String.Format("{0:####}", AddedRowList.Count)
-        Dim textRowsDeleted = "Rows Deleted       :  " & String.Format("{0:####}", DeletedRowList.Count)
-        Dim textRowsModified = "Rows Modified      :  " & String.Format("{0:####}", ModifiedRowList.Count)
-        Dim textRowsDetached = "Rows Detached    :  " & String.Format("{0:####}", DetachedRowList.Count)
-        Dim textUnusedRows = "Rows Unchanged  :  " & String.Format("{0:####}", UnchangedRowCount)
+        ' Rows added, deleted or edited since the form was built change the total, and the
+        ' table's rows still hold the deleted ones until the save, so it is counted now.
+        TotalRecords = Main.SNLDataSet.Tables(TableName).Rows.Count
+        ' The "0" format prints a zero count as 0.
+        Dim textRowsAdded = "Rows Added         :  " & String.Format("{0:0}", AddedRowList.Count)
+        Dim textRowsDeleted = "Rows Deleted       :  " & String.Format("{0:0}", DeletedRowList.Count)
+        Dim textRowsModified = "Rows Modified      :  " & String.Format("{0:0}", ModifiedRowList.Count)
+        Dim textRowsDetached = "Rows Detached    :  " & String.Format("{0:0}", DetachedRowList.Count)
+        Dim textUnusedRows = "Rows Unchanged  :  " & String.Format("{0:0}", UnchangedRowCount)
 
         Try
             ' With all four lists empty there is nothing to clear, so returning early leaves the

@@ -350,7 +350,7 @@ Public Class UnknownShowForm
 
 
     ''' <summary>
-    ''' Adds the search columns, places the parent buttons beside the grid and hooks lstOrigin's
+    ''' Adds the search columns, places the parent buttons beside the grid and hooks the two lists'
     ''' Click.
     ''' </summary>
     Public Overrides Sub AdditionalControlAdjustments()
@@ -368,9 +368,10 @@ Public Class UnknownShowForm
             ControlButtons.MoveParentButtons(Me, New System.Drawing.Point(.Location.X + .Size.Width + 10, .Location.Y + .Size.Height - 235))
         End With
 
-        '--- Origin list box click
+        '--- Origin and Format list box clicks
 
         AddHandler Me.Controls("lstOrigin").Click, AddressOf HandleListBoxButtonClick
+        AddHandler Me.Controls("lstFormat").Click, AddressOf HandleListBoxButtonClick
 
     End Sub
 
@@ -429,6 +430,7 @@ Public Class UnknownShowForm
                 .DisplayMember = "Format"
                 .ValueMember = "Format"
             End With
+            Me.Controls("lstFormat").Visible = False
 
         Catch ex As Exception
             MessageControl.ErrMsgX(ex, "", True)
@@ -436,11 +438,12 @@ Public Class UnknownShowForm
     End Sub
 
     ''' <summary>
-    ''' Runs on lstOrigin's Click; nothing is copied while edits are not allowed.
+    ''' Runs on the Click of lstOrigin or lstFormat and fills the visible one's field; nothing is
+    ''' copied while edits are not allowed.
     ''' </summary>
     Public Sub HandleListBoxButtonClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            '--- control putting data into txtOrigin
+            '--- control putting data into txtOrigin or txtFormat
 
             If ControlButtons.ButtonStateX <> ButtonControl.ButtonCollectionState.EditsNotAllowed Then
 
@@ -449,8 +452,10 @@ Public Class UnknownShowForm
                 If Me.Controls("lstOrigin").Visible Then
                     '--- get Origin code
                     Me.Controls("txtOrigin").Text = CType(Me.Controls("lstOrigin"), ListBox).SelectedValue.ToString
+                ElseIf Me.Controls("lstFormat").Visible Then
+                    Me.Controls("txtFormat").Text = CType(Me.Controls("lstFormat"), ListBox).SelectedValue.ToString
                 Else
-                    '--- raise exception as the Origin ListBox is not visible
+                    '--- raise exception as neither ListBox is visible
                     Throw New Exception("At least one ListBox should be visible!")
                 End If
 

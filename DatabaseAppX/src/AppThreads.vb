@@ -30,15 +30,16 @@ Module AppThreads
 
         Try
 
-            ' The caller must pack the ArrayList in this order: DataSet, selection, columns to
-            ' fetch, key names, procedure list. A wrong type throws here and is caught below.
+            ' The caller must pack the ArrayList in this order: DataSet, primary table name, SQL
+            ' commands, request list, auto-increment list. A wrong type throws here and is caught
+            ' below.
             Dim args As ArrayList = CType(e.Argument, ArrayList)
             Dim dsX As DataSet = CType(args(0), DataSet)
-            Dim Selection As String = DirectCast(args(1), String)
-            Dim ColumnsToFetch As Dictionary(Of String, String) = CType(args(2), Dictionary(Of String, String))
-            Dim PrimaryKeyNames As Dictionary(Of String, String) = CType(args(3), Dictionary(Of String, String))
-            Dim ProcedureGeneratedList As List(Of String) = CType(args(4), List(Of String))
-            Data.GetTablesAndMetaData(dsX, Selection, ColumnsToFetch, PrimaryKeyNames, ProcedureGeneratedList)
+            Dim PrimaryTableName As String = DirectCast(args(1), String)
+            Dim TableNameSQLCommands As Dictionary(Of String, String) = CType(args(2), Dictionary(Of String, String))
+            Dim RequestList As Dictionary(Of String, String) = CType(args(3), Dictionary(Of String, String))
+            Dim AutoIncrementList As List(Of String) = CType(args(4), List(Of String))
+            Data.GetTablesAndMetaData(dsX, PrimaryTableName, TableNameSQLCommands, RequestList, AutoIncrementList)
 
         Catch ex As Exception
 
@@ -52,13 +53,13 @@ Module AppThreads
 
         Try
 
-            ' The expected order is string, DataSet, filter, original schema.
-            Dim ArgsList1 As ArrayList = CType(e.Argument, ArrayList)
-            Dim strX As String = DirectCast(ArgsList1(0), String)
-            Dim dsX As DataSet = CType(ArgsList1(1), DataSet)
-            Dim stmFilter As String = DirectCast(ArgsList1(2), String)
-            Dim OriginalSchema As String = DirectCast(ArgsList1(3), String)
-            Data.UpdateDatabase(strX, dsX, stmFilter, OriginalSchema)
+            ' The expected order is connection string, DataSet, table name, select command.
+            Dim ArgsList As ArrayList = CType(e.Argument, ArrayList)
+            Dim ConnectionStringX As String = DirectCast(ArgsList(0), String)
+            Dim dsX As DataSet = CType(ArgsList(1), DataSet)
+            Dim TableNameX As String = DirectCast(ArgsList(2), String)
+            Dim CommandStringX As String = DirectCast(ArgsList(3), String)
+            Data.UpdateDatabase(ConnectionStringX, dsX, TableNameX, CommandStringX)
 
         Catch ex As Exception
 
@@ -72,17 +73,17 @@ Module AppThreads
 
         Try
 
-            ' The expected order is DataSet, table, order column, primary key, foreign key,
-            ' selection, child table.
+            ' The expected order is DataSet, old parent table, old child table, new parent table,
+            ' new child table, new parent select, new child select.
             Dim FuncArgs As ArrayList = CType(e.Argument, ArrayList)
             Dim dsX As DataSet = CType(FuncArgs(0), DataSet)
-            Dim TableName As String = DirectCast(FuncArgs(1), String)
-            Dim ColumnToOrderBy As String = DirectCast(FuncArgs(2), String)
-            Dim PKeyName As String = DirectCast(FuncArgs(3), String)
-            Dim FKeyName As String = DirectCast(FuncArgs(4), String)
-            Dim Selection As String = DirectCast(FuncArgs(5), String)
-            Dim ChildTable As String = DirectCast(FuncArgs(6), String)
-            Data.ReorderKeys(dsX, TableName, ColumnToOrderBy, PKeyName, FKeyName, Selection, ChildTable)
+            Dim OldParentTableName As String = DirectCast(FuncArgs(1), String)
+            Dim OldChildTableName As String = DirectCast(FuncArgs(2), String)
+            Dim NewParentTableName As String = DirectCast(FuncArgs(3), String)
+            Dim NewChildTableName As String = DirectCast(FuncArgs(4), String)
+            Dim NewParentSQLSelect As String = DirectCast(FuncArgs(5), String)
+            Dim NewChildSQLSelect As String = DirectCast(FuncArgs(6), String)
+            Data.ReorderKeys(dsX, OldParentTableName, OldChildTableName, NewParentTableName, NewChildTableName, NewParentSQLSelect, NewChildSQLSelect)
 
         Catch ex As Exception
 
@@ -117,7 +118,7 @@ Module AppThreads
                     ' Progress is applied only while the bar is below its maximum, so reports
                     ' after it fills are ignored. The status shows the value as a share of the
                     ' maximum: 50 against a maximum of 200 shows "25%".
-                    If CInt(My.Forms.Startup.progbarX.Value) < My.Forms.Startup.progbarX.Maximum Then
+                    If My.Forms.Startup.progbarX.Value < My.Forms.Startup.progbarX.Maximum Then
                         My.Forms.Startup.progbarX.Value = e.ProgressPercentage
                         FormControl.SetStatusMessage(My.Forms.Startup.statlblX, "Working ... " & Math.Round(e.ProgressPercentage / My.Forms.Startup.progbarX.Maximum * 100, 0) & "% ")
                     End If

@@ -95,7 +95,7 @@ Partial Public MustInherit Class ChildformX
             SNLDataSet.Tables(PrimaryTableName).DefaultView.Sort = DefaultViewSortOrder
             ParentNavX = New NameSpaceX.NavControlX
             ' ParentNavX walks the secondary table, the one shown in the parent grid.
-            ParentNavX.AssignNavX(SNLDataSet.Tables(SecondaryTableName), 1, 14, True)
+            ParentNavX.AssignNavX(SNLDataSet.Tables(SecondaryTableName), NavControlX.CommandButtonsX.Move, NavControlX.CommandButtonsX.All, True)
             ParentNavX.Visible = False
             ' ParentNavX shares NavX's location, and btnGridHandler shows only one of them at a
             ' time.
@@ -113,23 +113,23 @@ Partial Public MustInherit Class ChildformX
 
     Public Sub btnBrowseHandler(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            Dim FormX As New OpenFileDialog()
-            FormX.Title = "Preview Image Open File Dialog"
+            Dim FileDialogX As New OpenFileDialog()
+            FileDialogX.Title = "Preview Image Open File Dialog"
             'Change as necessary
-            FormX.InitialDirectory = ConfigFile.Application.ImagePath
-            FormX.Filter = "Bitmap File|*.Bmp|JPEG File|*.Jpg|All Files|*.*"
+            FileDialogX.InitialDirectory = ConfigFile.Application.ImagePath
+            FileDialogX.Filter = "Bitmap File|*.Bmp|JPEG File|*.Jpg|All Files|*.*"
             ' FilterIndex is 1-based, so 2 preselects the JPEG filter.
-            FormX.FilterIndex = 2
-            FormX.RestoreDirectory = True
-            FormX.CheckPathExists = True
-            FormX.CheckFileExists = True
+            FileDialogX.FilterIndex = 2
+            FileDialogX.RestoreDirectory = True
+            FileDialogX.CheckPathExists = True
+            FileDialogX.CheckFileExists = True
             'Show dialog box with specified properties in code above
-            If FormX.ShowDialog() = DialogResult.OK Then
+            If FileDialogX.ShowDialog() = DialogResult.OK Then
                 ' Only files under ImagePath are accepted, because the text box stores the path
                 ' relative to that folder.
-                If FormX.FileName.Contains(ConfigFile.Application.ImagePath) Then
-                    If ControlInputs.HandlePreviewImage(Me, FormX.FileName.Replace(ConfigFile.Application.ImagePath, ""), "picPreviewImage") Then
-                        CType(Me.Controls("txtPreviewImagePath"), TextBox).Text = FormX.FileName.Replace(ConfigFile.Application.ImagePath, "")
+                If FileDialogX.FileName.Contains(ConfigFile.Application.ImagePath) Then
+                    If ControlInputs.HandlePreviewImage(Me, FileDialogX.FileName.Replace(ConfigFile.Application.ImagePath, ""), "picPreviewImage") Then
+                        CType(Me.Controls("txtPreviewImagePath"), TextBox).Text = FileDialogX.FileName.Replace(ConfigFile.Application.ImagePath, "")
                         ' In the Add states, the edit-detection call is skipped.
                         If Not (ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.Add Or ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.AddWithUnCommittedChanges) Then
                             ControlInputs.EditDetected(CType(Me.Controls("txtPreviewImagePath"), TextBox), New EventArgs)
@@ -139,8 +139,8 @@ Partial Public MustInherit Class ChildformX
                     End If 'HandlePreviewImage
                 Else
                     MsgX.Show("Preview images must be located within Preview folder.", MessageBoxIcon.Information)
-                End If 'FormX.FileName.Contains(ConfigFile.Application.ImagePath)
-            End If 'FormX.ShowDialog
+                End If 'FileDialogX.FileName.Contains(ConfigFile.Application.ImagePath)
+            End If 'FileDialogX.ShowDialog
         Catch ex As Exception
             ErrMsgX(ex, "", True)
         End Try
@@ -380,7 +380,7 @@ Partial Public MustInherit Class ChildformX
     Public Sub SetGridColors(ByVal formX As DatabaseAppX.ChildformX, ByRef ListX As List(Of UInt32), ByVal ColorX As Color)
         Try
             Dim Index As UInt32
-            For Each Index In CType(ListX, List(Of UInt32))
+            For Each Index In ListX
                 ' An index outside the grid throws. The exception is reported and later entries
                 ' are not colored.
                 formX.gridPrimary.Rows(CInt(Index)).DefaultCellStyle.ForeColor = ColorX
@@ -392,36 +392,36 @@ Partial Public MustInherit Class ChildformX
 
     Public Sub ReplaceValues(ByVal formX As DatabaseAppX.ChildformX, ByRef ListX As List(Of UInt32), ByVal NewSortCriteria As String)
         Try
-            With CType(formX, DatabaseAppX.ChildformX)
+            With formX
                 ' Each stored index is read under the order named by NewSortCriteria and looked up
                 ' again under the other order, which is the one left on the view and bindPrimary
                 ' when the loop ends. Example: a record at position 4 under one order may sit at
                 ' position 17 under the other, so 4 is replaced by 17.
-                If NewSortCriteria = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder Then
+                If NewSortCriteria = formX.DefaultViewSortOrder Then
                     'current value = Pk, New Value = SecondaryPK
                     For i As UInt32 = 0 To CType(ListX.Count - 1, UInt32)
                         Dim OldValue
-                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder
-                        CType(formX, DatabaseAppX.ChildformX).bindPrimary.Sort = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder
+                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = formX.DefaultViewSortOrder
+                        formX.bindPrimary.Sort = formX.DefaultViewSortOrder
                         OldValue = SNLDataSet.Tables(.PrimaryTableName).DefaultView.Item(CInt(ListX.Item(CInt(i))))(.PrimaryTablePrimaryKeyName)
-                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder
-                        CType(formX, DatabaseAppX.ChildformX).bindPrimary.Sort = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder
+                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = formX.AlternateDefaultViewSortOrder
+                        formX.bindPrimary.Sort = formX.AlternateDefaultViewSortOrder
                         ' Find gets a single key value here, so AlternateDefaultViewSortOrder has
                         ' to sort on one column holding the primary key. A different column count
                         ' makes Find throw, and the remaining indices keep their old values.
                         ListX(CInt(i)) = CType(SNLDataSet.Tables(.PrimaryTableName).DefaultView.Find(OldValue), UInt32)
                     Next
-                ElseIf NewSortCriteria = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder Then
+                ElseIf NewSortCriteria = formX.AlternateDefaultViewSortOrder Then
                     Dim NewValueX(1) 'SecondaryTableKey , Primary Table Key
                     ' A record missing from the view makes Find return -1, which does not convert
                     ' to UInt32. The exception stops the remapping and is reported.
                     For i As UInt32 = 0 To CType(ListX.Count - 1, UInt32)
-                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder
-                        CType(formX, DatabaseAppX.ChildformX).bindPrimary.Sort = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder
+                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = formX.AlternateDefaultViewSortOrder
+                        formX.bindPrimary.Sort = formX.AlternateDefaultViewSortOrder
                         NewValueX(0) = SNLDataSet.Tables(.PrimaryTableName).DefaultView.Item(CInt(ListX.Item(CInt(i))))(.SecondaryTablePrimaryKeyName)
                         NewValueX(1) = SNLDataSet.Tables(.PrimaryTableName).DefaultView.Item(CInt(ListX.Item(CInt(i))))(.PrimaryTablePrimaryKeyName)
-                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder
-                        CType(formX, DatabaseAppX.ChildformX).bindPrimary.Sort = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder
+                        SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = formX.DefaultViewSortOrder
+                        formX.bindPrimary.Sort = formX.DefaultViewSortOrder
                         ' Find gets two key values here, so DefaultViewSortOrder has to sort on
                         ' the secondary table key first and the primary key second, in that order.
                         ListX(CInt(i)) = CType(SNLDataSet.Tables(.PrimaryTableName).DefaultView.Find(NewValueX), UInt32)
@@ -438,7 +438,7 @@ Partial Public MustInherit Class ChildformX
     Public Sub AlterModificationList(ByVal formX As DatabaseAppX.ChildformX)
         Try
             Dim NewSortCriteria As String
-            With CType(formX, DatabaseAppX.ChildformX)
+            With formX
                 ' Colors are cleared while the lists still hold the old positions. After
                 ' remapping, those positions would point at other rows, and the old rows would
                 ' keep a stale color.
@@ -447,27 +447,27 @@ Partial Public MustInherit Class ChildformX
                 FormControl.ResetDataGridViewColorStatus(.gridPrimary, TableStateX.ModifiedRowList)
                 ' The current sort must equal one of the two orders exactly. Otherwise an
                 ' exception is raised and reported, and nothing is remapped.
-                If SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder Then
-                    NewSortCriteria = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder
-                ElseIf SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = CType(formX, DatabaseAppX.ChildformX).AlternateDefaultViewSortOrder Then
-                    NewSortCriteria = CType(formX, DatabaseAppX.ChildformX).DefaultViewSortOrder
+                If SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = formX.DefaultViewSortOrder Then
+                    NewSortCriteria = formX.AlternateDefaultViewSortOrder
+                ElseIf SNLDataSet.Tables(.PrimaryTableName).DefaultView.Sort = formX.AlternateDefaultViewSortOrder Then
+                    NewSortCriteria = formX.DefaultViewSortOrder
                 Else
                     Throw New Exception("AlterModificationList")
                 End If
-                If CType(formX, DatabaseAppX.ChildformX).TableStateX.AddedRowList.Count > 0 Then
-                    ReplaceValues(formX, CType(formX, DatabaseAppX.ChildformX).TableStateX.AddedRowList, NewSortCriteria)
+                If formX.TableStateX.AddedRowList.Count > 0 Then
+                    ReplaceValues(formX, formX.TableStateX.AddedRowList, NewSortCriteria)
                 End If
-                If CType(formX, DatabaseAppX.ChildformX).TableStateX.DeletedRowList.Count > 0 Then
-                    ReplaceValues(formX, CType(formX, DatabaseAppX.ChildformX).TableStateX.DeletedRowList, NewSortCriteria)
+                If formX.TableStateX.DeletedRowList.Count > 0 Then
+                    ReplaceValues(formX, formX.TableStateX.DeletedRowList, NewSortCriteria)
                 End If
-                If CType(formX, DatabaseAppX.ChildformX).TableStateX.ModifiedRowList.Count > 0 Then
-                    ReplaceValues(formX, CType(formX, DatabaseAppX.ChildformX).TableStateX.ModifiedRowList, NewSortCriteria)
+                If formX.TableStateX.ModifiedRowList.Count > 0 Then
+                    ReplaceValues(formX, formX.TableStateX.ModifiedRowList, NewSortCriteria)
                 End If
                 ' List entries are used directly as gridPrimary row indices, so the grid must show
                 ' rows in the DefaultView order.
-                SetGridColors(formX, CType(formX, DatabaseAppX.ChildformX).TableStateX.AddedRowList, ConfigFile.Application.AddedRecordColor)
-                SetGridColors(formX, CType(formX, DatabaseAppX.ChildformX).TableStateX.DeletedRowList, ConfigFile.Application.DeletedRecordColor)
-                SetGridColors(formX, CType(formX, DatabaseAppX.ChildformX).TableStateX.ModifiedRowList, ConfigFile.Application.ModifiedRecordColor)
+                SetGridColors(formX, formX.TableStateX.AddedRowList, ConfigFile.Application.AddedRecordColor)
+                SetGridColors(formX, formX.TableStateX.DeletedRowList, ConfigFile.Application.DeletedRecordColor)
+                SetGridColors(formX, formX.TableStateX.ModifiedRowList, ConfigFile.Application.ModifiedRecordColor)
             End With
         Catch ex As Exception
             ErrMsgX(ex, "", True)

@@ -189,11 +189,7 @@ Public Class ConfigFile
         Public Shared ReadOnly Property ParentButtonNames() As String()
             Get
                 Try
-                    Dim x As String
-                    x = Replace(My.Settings.PrimaryButtons, " ", "", 1, -1, CompareMethod.Text)
-                    Dim xx() As String = Split(x, ",", -1, CompareMethod.Text)
-
-                    Return xx
+                    Return Split(Replace(My.Settings.PrimaryButtons, " ", "", 1, -1, CompareMethod.Text), ",", -1, CompareMethod.Text)
                 Catch ex As Exception
                     ' Callers must handle Nothing as well as an array.
                     Return Nothing
@@ -204,11 +200,7 @@ Public Class ConfigFile
         Public Shared ReadOnly Property ChildButtonNames() As String()
             Get
                 Try
-                    Dim x As String
-                    x = Replace(My.Settings.SecondaryButtons, " ", "", 1, -1, CompareMethod.Text)
-                    Dim xx() As String = Split(x, ",", -1, CompareMethod.Text)
-
-                    Return xx
+                    Return Split(Replace(My.Settings.SecondaryButtons, " ", "", 1, -1, CompareMethod.Text), ",", -1, CompareMethod.Text)
                 Catch ex As Exception
                     Return Nothing
                 End Try
@@ -413,10 +405,10 @@ Public Class ConfigFile
         Public Shared Function ValidImage(ByVal FileNameX As String) As Boolean
 
             Try
-                Dim x As Image
-                x = Image.FromFile(FileNameX)
+                Dim ImageX As Image
+                ImageX = Image.FromFile(FileNameX)
                 ' Image.FromFile holds the file until the image is disposed.
-                x.Dispose()
+                ImageX.Dispose()
                 Return True
             Catch ex As Exception
                 Return False
@@ -429,8 +421,8 @@ Public Class ConfigFile
         ''' </summary>
         Public Shared Function ValidIcon(ByVal FileNameX As String) As Boolean
             Try
-                Dim x As New Icon(FileNameX)
-                x.Dispose()
+                Dim IconX As New Icon(FileNameX)
+                IconX.Dispose()
                 Return True
             Catch ex As Exception
                 Return False

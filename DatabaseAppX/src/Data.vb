@@ -18,7 +18,6 @@ Public Class Data
 
     Public Sub CopyFile(ByVal SrcPath As String, ByVal SrcName As String, _
         ByVal DestPath As String, ByVal DestName As String, ByVal progbarX As ToolStripProgressBar)
-        Dim sourceFile As IO.FileInfo
         Dim mySource As IO.FileStream = Nothing
         Dim myDestination As IO.FileStream = Nothing
         Dim SourceName As String
@@ -29,7 +28,6 @@ Public Class Data
             ' The names are joined by plain concatenation, so each path must end with a separator.
             SourceName = SrcPath & SrcName
             DestinationName = DestPath & DestName
-            sourceFile = New IO.FileInfo(SourceName)
             ' FileMode.Open requires the source file to exist. FileMode.Create overwrites an
             ' existing destination.
             mySource = New IO.FileStream(SourceName, IO.FileMode.Open)
@@ -351,7 +349,6 @@ Public Class Data
             ByVal FormControlX As List(Of ConstraintX)) As Boolean
 
         Dim datarowx As DataRow
-        Dim ConstraintCounter As Integer = 0
 
         Try
             ' The function returns True unless one of the handlers runs. When a handler runs, the
@@ -432,8 +429,6 @@ Public Class Data
 
                     End If
                 End If
-                ' Every entry is counted, not only the ones written to the row.
-                ConstraintCounter += 1
             Next
 
             'add datarow to datatable
@@ -587,9 +582,9 @@ Public Class Data
             'by setting the corresponding foreign key value to the foreign id or uinteger
             For i = 0 To tableX.DefaultView.Count - 1
                 'cycle through all rows until we find a match
-                If ValueX = tableX.DefaultView(CType(i, Integer))(ValueXColumnName).ToString Then
+                If ValueX = tableX.DefaultView(i)(ValueXColumnName).ToString Then
                     'extract the foreign key value
-                    FindForeignKey = CUInt(tableX.DefaultView(CType(i, Integer))(KeyColumnNameX))
+                    FindForeignKey = CUInt(tableX.DefaultView(i)(KeyColumnNameX))
                     Exit Function
                 End If
             Next
@@ -703,7 +698,7 @@ Public Class Data
 
 
         Dim ShowDateX As DateTime
-        Dim NewParentRowIndex As Integer = 0
+        Dim NewParentKey As Integer = 0
         Dim NewParent_ChildRecordChangedCounter As Integer = 0
         Dim OldParentDataTable As DataTable
         Dim OldChildDataTable As DataTable
@@ -745,14 +740,14 @@ Public Class Data
                 ' Parents are matched by the show date as text. This requires the same date
                 ' formatting here and in FindForeignKey, and requires show dates to be unique in
                 ' the new parent table, because the first match wins.
-                NewParentRowIndex = CInt(FindForeignKey(NewParentDataTable, ShowDateX.ToString, "ShowDate", "GuestListID"))
+                NewParentKey = CInt(FindForeignKey(NewParentDataTable, ShowDateX.ToString, "ShowDate", "GuestListID"))
 
                 ' A zero result means no match, so a parent key of 0 cannot be told apart from a
                 ' miss.
-                If NewParentRowIndex <> 0 Then
-                    Row("GuestListID") = NewParentRowIndex
+                If NewParentKey <> 0 Then
+                    Row("GuestListID") = NewParentKey
                     'reset match switch to 0
-                    NewParentRowIndex = 0
+                    NewParentKey = 0
 
                     NewParentMatches += 1
                     NewParent_ChildRecordChangedCounter += 1

@@ -209,7 +209,6 @@ Public Class DataValidation
             Dim DerivedForeignKeys As New DataTable
             CreateTableFromQuery(DerivedForeignKeys, "DerivedForeignKeys", New String() {"PK_TABLE_NAME", "FK_TABLE_NAME", "FK_COLUMN_NAME"})
 
-            Dim i As Int32 = 0
             For Each rowX As DataRow In FkCollection
                 ' Relations are made only between tables already loaded into SNLDataSet, so this
                 ' depends on FillDataSetSchema having run.
@@ -224,8 +223,6 @@ Public Class DataValidation
                     ' created above. The other schema columns are not carried into the report.
                     DerivedForeignKeys.ImportRow(rowX)
                 End If
-
-                i += 1
             Next
 
             'Display ForeignKeys for debug purposes 
@@ -604,7 +601,7 @@ Public Class DataValidation
 
                     Dim CompareKeyX As UInt32
                     Dim CompareTableX As String = CType(CType(controlX,
-                                            ListBox).DataSource, BindingSource).DataMember.ToString
+                                            ListBox).DataSource, BindingSource).DataMember
                     Dim CompareDisplayX As String = CType(controlX,
                                             ListBox).DisplayMember
                     Dim ComparisonX As String = CType(controlX, ListBox).SelectedValue.ToString
@@ -780,7 +777,6 @@ Public Class DataValidation
             ' months ahead still passes. Both bounds are inclusive. The minimum is parsed with the
             ' current culture's date order.
             Dim MaxTime As Date = Now.AddMonths(6)
-            Dim Variable As Date = DateValue(StringX)
 
             VerifyDateRange = False
 

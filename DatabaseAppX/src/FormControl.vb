@@ -825,9 +825,8 @@ Public Class FormControl
     Public Shared Sub ResetDataGridViewColorStatus(ByRef gridX As DataGridView, ByVal RowListX As List(Of UInteger))
         'changes all grid text colors to the Unchanged record color to signify an Unchanged record
         Try
-            Dim ColorChangeStopwatch As Long = Stopwatch.GetTimestamp
             For i As Integer = 0 To gridX.Rows.Count - 1
-                gridX.Rows(CInt(i)).DefaultCellStyle.ForeColor = ConfigFile.Application.UnchangedRecordColor
+                gridX.Rows(i).DefaultCellStyle.ForeColor = ConfigFile.Application.UnchangedRecordColor
             Next
         Catch ex As IndexOutOfRangeException
             MessageControl.ErrMsgX(ex)

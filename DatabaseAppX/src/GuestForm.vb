@@ -141,12 +141,12 @@ Public Class GuestForm : Inherits ParentFormX
                 .TextAlign = HorizontalAlignment.Center
             End With
 
-            With TryCast(Controls("txtHost"), Control)
+            With Controls("txtHost")
                 ' txtHost
                 .Width += 150
             End With
 
-            With TryCast(Controls("txtMusicalGuest"), Control)
+            With Controls("txtMusicalGuest")
                 ' txtMusicalGuest
                 .Width += 245
             End With
@@ -165,15 +165,15 @@ Public Class GuestForm : Inherits ParentFormX
             Dim CheckBoxDisplacementX As UInt32 = 330
             Dim CheckBoxDisplacementY As UInt32 = 25
 
-            With TryCast(Controls("chkHave"), Control)
+            With Controls("chkHave")
                 .Location = New Point(.Location.X + CheckBoxDisplacementX, .Location.Y - CheckBoxDisplacementY)
             End With
 
-            With TryCast(Controls("chkIncomplete"), Control)
+            With Controls("chkIncomplete")
                 .Location = New Point(.Location.X + CheckBoxDisplacementX, .Location.Y - CheckBoxDisplacementY + 1)
             End With
 
-            With TryCast(Controls("chkBadShow"), Control)
+            With Controls("chkBadShow")
                 .Location = New Point(.Location.X + CheckBoxDisplacementX, .Location.Y - CheckBoxDisplacementY + 2)
             End With
 

@@ -159,12 +159,12 @@ Public Class InputControl
 
         Dim ImageRatioX As Boolean
         Dim status As Boolean = True
-        Dim TwoX As Integer
-        Dim OneX As Integer = 160
+        Dim WidthX As Integer
+        Dim HeightX As Integer = 160
         ' Integer assignment rounds the Double result: 160 * 4 / 3 = 213.33 gives 213, and 160 *
         ' 16 / 9 = 284.44 at 161 gives 284. The box is therefore 213x160 for 4:3 and 284x160 for
         ' wide images, before scaling by Main.FormResizeRatioX and Main.FormResizeRatioY.
-        TwoX = OneX * 4 / 3
+        WidthX = HeightX * 4 / 3
         Dim PictureBoxX = CType(formX.Controls(PictureBoxNameX), PictureBox)
         Try
             PictureBoxX.WaitOnLoad = False
@@ -181,19 +181,19 @@ Public Class InputControl
             ' goes back to 4:3 and shows "Preview Not Available.Bmp", or nothing if that file is
             ' not a valid image.
             If (Not String.IsNullOrEmpty(PathX)) And PathX.Length >= 5 Then
-                Dim MTconfigPath As IO.FileInfo = New IO.FileInfo(ConfigFile.Application.ImagePath & PathX)
+                Dim ImageFileX As IO.FileInfo = New IO.FileInfo(ConfigFile.Application.ImagePath & PathX)
 
-                If MTconfigPath.Exists Then
+                If ImageFileX.Exists Then
                     Dim ImageX As Image = Image.FromFile(ConfigFile.Application.ImagePath & PathX)
 
                     If (ImageX.Width / ImageX.Height) > 1.59 Then 'set for widescreen
-                        TwoX = OneX * 16 / 9
+                        WidthX = HeightX * 16 / 9
                         If Not ImageRatioX Then
-                            PictureBoxX.Size = New Size(TwoX * Main.FormResizeRatioX, OneX * Main.FormResizeRatioY)
+                            PictureBoxX.Size = New Size(WidthX * Main.FormResizeRatioX, HeightX * Main.FormResizeRatioY)
                         End If
                     Else
                         If ImageRatioX Then
-                            PictureBoxX.Size = New Size(TwoX * Main.FormResizeRatioX, OneX * Main.FormResizeRatioY)
+                            PictureBoxX.Size = New Size(WidthX * Main.FormResizeRatioX, HeightX * Main.FormResizeRatioY)
                         End If
                     End If
                     ' Only its size was needed; LoadAsync reads the file again.
@@ -203,10 +203,10 @@ Public Class InputControl
                     ' A missing file is thrown on purpose so that the catch block shows "Preview
                     ' Image Missing.Bmp" and the function returns False.
                     Throw New Exception
-                End If 'MTconfigPath/ImageX
+                End If 'ImageFileX/ImageX
             Else
                 If ImageRatioX Then
-                    PictureBoxX.Size = New Size(TwoX * Main.FormResizeRatioX, OneX * Main.FormResizeRatioY)
+                    PictureBoxX.Size = New Size(WidthX * Main.FormResizeRatioX, HeightX * Main.FormResizeRatioY)
                 End If
                 If ConfigFile.Application.ValidImage((ConfigFile.Application.ImagePath & "Preview Not Available.Bmp")) Then
                     PictureBoxX.LoadAsync(ConfigFile.Application.ImagePath & "Preview Not Available.Bmp")
@@ -220,7 +220,7 @@ Public Class InputControl
 
                 If ConfigFile.Application.ValidImage((ConfigFile.Application.ImagePath & "Preview Image Missing.Bmp")) Then
                     If ImageRatioX Then
-                        PictureBoxX.Size = New Size(TwoX * Main.FormResizeRatioX, OneX * Main.FormResizeRatioY)
+                        PictureBoxX.Size = New Size(WidthX * Main.FormResizeRatioX, HeightX * Main.FormResizeRatioY)
                     End If
                     PictureBoxX.LoadAsync(ConfigFile.Application.ImagePath & "Preview Image Missing.Bmp")
                 Else
@@ -292,7 +292,7 @@ Public Class InputControl
     Public Sub EditDetected(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             ' The control's Tag must be set. Only text that differs from Tag counts as an edit.
-            If CType(sender, TextBox).Text.ToString <> CType(sender, TextBox).Tag.ToString Then
+            If CType(sender, TextBox).Text <> CType(sender, TextBox).Tag.ToString Then
                 HandleEdit(sender)
             End If
         Catch x As Exception
@@ -364,7 +364,7 @@ Public Class InputControl
             ' box while it still reads "ValueUnchanged".
             senderX.Tag = "ValueUnchanged"
             ' ValueChanged is detached before Value is assigned here so that seeding the picker
-            ' does not write a date back into the mask box. It is attached again at 325.
+            ' does not write a date back into the mask box. It is attached again below.
             RemoveHandler formX.datepickerX.ValueChanged, AddressOf DatePickerValueChanged
             If formX.ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.Add Then
                 formX.datepickerX.Value = Date.Now
@@ -405,7 +405,6 @@ Public Class InputControl
             Dim datePickerX As DateTimePicker = CType(sender, DateTimePicker)
             Dim formX As ParentFormX = CType(datePickerX.Parent, ParentFormX)
             formX.datepickerX.Visible = False
-            Dim senderX As MaskedTextBox = CType(formX.Controls.Item(formX.datepickerX.Tag), MaskedTextBox)
             ' The mask is replaced to fit the chosen date. ClearInputControls resets it to
             ' "00/00/0000".
             CType(formX.Controls(formX.datepickerX.Tag.ToString), MaskedTextBox).Mask = SetTextBoxMask(CDate(formX.datepickerX.Value.ToString("d")))

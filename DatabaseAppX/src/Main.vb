@@ -40,8 +40,8 @@ Module Main
     End Function
 
     Public Sub UnhandledExceptionX(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
-        Dim n As Exception = CType(e.ExceptionObject, Exception)
-        ErrMsgX(n, n.StackTrace, True)
+        Dim ExceptionX As Exception = CType(e.ExceptionObject, Exception)
+        ErrMsgX(ExceptionX, ExceptionX.StackTrace, True)
     End Sub
 
     Public Sub ThreadHandlerX(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)

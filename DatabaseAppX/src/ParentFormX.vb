@@ -101,10 +101,8 @@ Partial Public MustInherit Class ParentFormX
             Me.Show()
             ' Load background images if they are configured and directories exist
             If ConfigFile.Application.BackImage <> ConfigFile.Application.BackgroundPath + My.Settings.BlankImage Then
-                ' CInt throws OverflowException for a setting beyond Integer range, and that case
-                ' is reported without the table-lock message. The timer starts only when a
-                ' non-blank background is configured.
-                TimerX.Interval = CInt(My.Settings.BackgroundLoadDelay)
+                ' The timer starts only when a non-blank background is configured.
+                TimerX.Interval = My.Settings.BackgroundLoadDelay
                 TimerX.Start()
             End If
         Catch ex As OverflowException
@@ -203,7 +201,7 @@ Partial Public MustInherit Class ParentFormX
 
             ' Build navigator control
             NavX = New NavControlX
-            NavX.AssignNavX(Main.SNLDataSet.Tables(PrimaryTableName), 1, 14, True)
+            NavX.AssignNavX(Main.SNLDataSet.Tables(PrimaryTableName), NavControlX.CommandButtonsX.Move, NavControlX.CommandButtonsX.All, True)
             AddHandler NavX.TotalRecordsChange, AddressOf UpdateRecordTotals
             AddHandler NavX.TextBoxChange, AddressOf NavXTextBoxChange
             ' NavX is centred 70 pixels left of the middle and placed 50 pixels above the bottom

@@ -90,7 +90,6 @@ Public Class Reporting
 
     Friend Shared Sub DisplayTableRelations(ByVal datasetX As DataSet, ByVal FileNameX As String)
         Try
-            Dim FileInfoX As IO.FileInfo = New System.IO.FileInfo(FileNameX)
             ' Append mode adds to the end of the file and creates the file if it does not exist.
             ' Repeated runs accumulate in one file.
             Dim FileStreamX As IO.FileStream = New IO.FileStream(FileNameX, IO.FileMode.Append, IO.FileAccess.Write)
@@ -142,7 +141,6 @@ Public Class Reporting
         Try
             WidthQueue = New Queue
             WidthQueueCopy = New Queue
-            Dim filex As IO.FileInfo = New System.IO.FileInfo(FileNameX)
             Dim fsx As IO.FileStream = New IO.FileStream(FileNameX, IO.FileMode.Append, IO.FileAccess.Write)
             writerx = New IO.StreamWriter(fsx)
             For Each columnx As DataColumn In tableX.Columns
@@ -161,7 +159,7 @@ Public Class Reporting
                 ' leading spaces that TabularFormat writes. For example, widths 10 and 60 give 13
                 ' + 53 + 3 = 69.
                 If pos > 50 Then
-                    LineLength += CType(50, UShort)
+                    LineLength += 50
 
                 Else
                     LineLength += pos
@@ -187,7 +185,7 @@ Public Class Reporting
                 WidthQueueCopy = CType(WidthQueue.Clone, Queue)
                 For Each columnx As DataColumn In tableX.Columns
                     Dim ValueX As String = rowx.Item(columnx).ToString.Replace(ControlChars.Cr, String.Empty)
-                    If ValueX.ToString.Length > 45 Then
+                    If ValueX.Length > 45 Then
                         ' This width is discarded to keep the queue in step. The value is cut to
                         ' 45 characters and written in a 50-wide cell.
                         WidthQueueCopy.Dequeue()
@@ -252,8 +250,7 @@ Public Class Reporting
 
     Public Shared Sub DisplayTableConstraints(ByVal tableX As DataTable, ByVal FileNameX As String)
         Try
-            Dim FilePathX As String = FileNameX
-            Dim FileStreamX As IO.FileStream = New IO.FileStream(FilePathX, IO.FileMode.Append, IO.FileAccess.Write)
+            Dim FileStreamX As IO.FileStream = New IO.FileStream(FileNameX, IO.FileMode.Append, IO.FileAccess.Write)
             Dim StreamWriterX As IO.StreamWriter = New System.IO.StreamWriter(FileStreamX)
             Dim ConstraintX As Constraint
             StreamWriterX.WriteLine(BuildRepeatString("="c, 50))

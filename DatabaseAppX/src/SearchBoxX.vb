@@ -49,7 +49,7 @@ Partial Public Class SearchBoxX
 		BuildSearchBox(formX, SearchX)
 
 		' Must follow BuildSearchBox, which creates lblNotFound.
-		AddHandler CType(Me.Controls("lblNotFound"), Label).Click, AddressOf StopBlinkingTextTimer 'dismisses message timer
+		AddHandler Me.Controls("lblNotFound").Click, AddressOf StopBlinkingTextTimer 'dismisses message timer
 
 		Me.BackgroundImageLayout = Windows.Forms.ImageLayout.Stretch
 		Me.Visible = True
@@ -64,23 +64,23 @@ Partial Public Class SearchBoxX
 	End Sub
 
 	Private Sub StopBlinkingTextTimer(ByVal sender As Object, ByVal e As EventArgs)
-		If CType(Me.Controls("lblNotFound"), Label) IsNot Nothing Then
+		If Me.Controls("lblNotFound") IsNot Nothing Then
 			BlinkingTextTimer.Stop()
 			' The original text is kept in the label's Tag, so stopping never leaves the label
 			' blank.
-			CType(Me.Controls("lblNotFound"), Label).Text = CType(Me.Controls("lblNotFound"), Label).Tag
+			Me.Controls("lblNotFound").Text = Me.Controls("lblNotFound").Tag
 		End If
 	End Sub
 
 	Private Sub BlinkingTextTimer_Tick(ByVal sender As Object, ByVal e As EventArgs)		'message blinking timer
-		If CType(Me.Controls("lblNotFound"), Label) IsNot Nothing Then
+		If Me.Controls("lblNotFound") IsNot Nothing Then
 			' Tag starts as Nothing, which is not True, so the first tick blanks the text; each
 			' 400 ms tick then toggles it.
 			If BlinkingTextTimer.Tag = True Then
-				CType(Me.Controls("lblNotFound"), Label).Text = CType(Me.Controls("lblNotFound"), Label).Tag
+				Me.Controls("lblNotFound").Text = Me.Controls("lblNotFound").Tag
 				BlinkingTextTimer.Tag = False
 			Else
-				CType(Me.Controls("lblNotFound"), Label).Text = String.Empty
+				Me.Controls("lblNotFound").Text = String.Empty
 				BlinkingTextTimer.Tag = True
 			End If
 		End If

@@ -1,6 +1,5 @@
 Imports NameSpaceX
 Imports DataValidation
-Imports CodeMethods
 Partial Public Class SketchForm
     Inherits ChildformX
     ''' <summary>
@@ -466,14 +465,14 @@ Partial Public Class SketchForm
                     .Location = New Point(.Location.X + PosAdjustment, .Location.Y + ReverseAdjustment + 4)
                 End With
             End With
-        Catch IndexOutOfRange As System.IndexOutOfRangeException
+        Catch ex As System.IndexOutOfRangeException
             ' A name missing from Controls returns Nothing, so the member access fails and is
             ' caught by the general handler rather than this one.
-            ErrMsgX(IndexOutOfRange)
-        Catch OverflowExceptn As System.OverflowException
-            ErrMsgX(OverflowExceptn)
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+            ErrMsgX(ex)
+        Catch ex As System.OverflowException
+            ErrMsgX(ex)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
 
     End Sub
@@ -512,8 +511,8 @@ Partial Public Class SketchForm
             For Each Column As DataGridViewColumn In gridPrimary.Columns
                 Column.SortMode = DataGridViewColumnSortMode.NotSortable
             Next
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
     End Sub
     Public Overrides Sub AdjustSecondaryDataGrid()
@@ -549,8 +548,8 @@ Partial Public Class SketchForm
             For Each Column As DataGridViewColumn In gridSecondary.Columns
                 Column.SortMode = DataGridViewColumnSortMode.NotSortable
             Next
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
     End Sub
     ''' <summary>
@@ -589,8 +588,8 @@ Partial Public Class SketchForm
             CType(Me.Controls("lstFormat"), ListBox).DisplayMember = "Format"
             CType(Me.Controls("lstFormat"), ListBox).ValueMember = "Format"
             Me.Controls("lstFormat").Visible = False
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
 
     End Sub
@@ -637,8 +636,8 @@ Partial Public Class SketchForm
                     Me.Controls("lstType").Visible = True
                     Me.Controls("lstFormat").Visible = False
             End Select
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
     End Sub
 
@@ -665,8 +664,8 @@ Partial Public Class SketchForm
             If Not ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.Add And Not ControlButtons.ButtonStateX = ButtonControl.ButtonCollectionState.AddWithUnCommittedChanges Then
                 ControlInputs.HandleEdit(sender)
             End If
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
     End Sub
 
@@ -711,10 +710,10 @@ Partial Public Class SketchForm
                 ' including add.
                 ParentNavX.CurrentIndex = gridSecondary.CurrentRow.Index
             End If
-        Catch overflowException As System.OverflowException
-            ErrMsgX(overflowException)
-        Catch Exception As System.Exception
-            ErrMsgX(Exception)
+        Catch ex As System.OverflowException
+            ErrMsgX(ex)
+        Catch ex As System.Exception
+            ErrMsgX(ex)
         End Try
     End Sub
 

@@ -92,7 +92,7 @@ Partial Public Class Startup
             'Handle Database Selection and Data Loads
             Main.DetermineFormLocation(Me)
             Using g As Graphics = Me.CreateGraphics()
-                Dim dpiX As Object = CInt(g.DpiX)
+                Dim dpiX As Integer = CInt(g.DpiX)
                 ' The scale factor grows by a third for every 24 dpi over 96: 96 dpi gives 1.0,
                 ' 120 dpi gives 1.333 and 144 dpi gives 1.667.
                 Main.FormResizeRatioX = 1 + ((dpiX - 96) / 24) * 0.33333333
@@ -186,7 +186,7 @@ Partial Public Class Startup
             ' The background image waits for the timer, whose interval comes from
             ' BackgroundLoadDelay, so the form appears first.
             If ConfigFile.Application.StartUpImage <> ConfigFile.Application.BackgroundPath & My.Settings.BlankImage Then
-                timerX.Interval = CInt(My.Settings.BackgroundLoadDelay)
+                timerX.Interval = My.Settings.BackgroundLoadDelay
                 timerX.Start()
             End If
             PasswordAttempts = 0
@@ -196,22 +196,22 @@ Partial Public Class Startup
     End Sub
 #Region "------------------------Form Level Button Click Events and Handlers---------------"
     Sub btnDataPathClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim CurCDpath As String = ConfigFile.Connection.FullName
+        Dim CurrentDataPath As String = ConfigFile.Connection.FullName
         Try
             If Not Me.Controls("txtDataPath").Visible Then
                 ' The width is estimated from the path length: 7 pixels a character for paths
                 ' under 11 characters and 6 otherwise, so 40 characters give 240. The width is
                 ' then capped below so the box stays inside the form beside the label.
-                If CurCDpath.Length < 11 Then
-                    Me.Controls("txtDataPath").Width = CInt(CurCDpath.Length * 7)
+                If CurrentDataPath.Length < 11 Then
+                    Me.Controls("txtDataPath").Width = CInt(CurrentDataPath.Length * 7)
                 Else
-                    Me.Controls("txtDataPath").Width = CInt(CurCDpath.Length * 6)
+                    Me.Controls("txtDataPath").Width = CInt(CurrentDataPath.Length * 6)
                 End If
                 Dim MaxWidth As Short = Me.Width - Me.Controls("lblDataPath").Width - 10
                 If Me.Controls("txtDataPath").Width > MaxWidth Then
                     Me.Controls("txtDataPath").Width = MaxWidth
                 End If
-                Me.Controls("txtDataPath").Text = CurCDpath
+                Me.Controls("txtDataPath").Text = CurrentDataPath
                 Me.Controls("lblDataPath").Visible = True
                 Me.Controls("txtDataPath").Visible = True
             Else
@@ -224,7 +224,6 @@ Partial Public Class Startup
     End Sub
     Sub btnGetDatabaseClick(ByVal sender As Object, ByVal e As EventArgs)
         Try 'Path, file and connection string objects currently stored in the property file.
-            Dim CurrentPathX As String = ConfigFile.Connection.Path
             Dim BrowseDatabasesDialogX As New OpenFileDialog()
             Me.Controls("lblDataPath").Visible = False
             Me.Controls("txtDataPath").Visible = False
@@ -300,7 +299,6 @@ Partial Public Class Startup
         End Try
     End Sub
     Sub btnRestoreClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim NewName As New StringBuilder
         Dim RestoreFileDialogX As New OpenFileDialog()
         Try
             RestoreFileDialogX.Title = "SNLDatabase Open File Dialog"
@@ -451,21 +449,20 @@ Partial Public Class Startup
         End Try
     End Sub
     Sub btnFormIconClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim CurrentPathX As String = ConfigFile.Connection.Path
-        Dim BrowseDatabasesDialogX As New OpenFileDialog()
+        Dim BrowseIconsDialogX As New OpenFileDialog()
         Try
-            BrowseDatabasesDialogX.Title = "Form Icon Open File Dialog"
-            BrowseDatabasesDialogX.InitialDirectory = ConfigFile.Application.IconPath
-            BrowseDatabasesDialogX.Filter = " Icon File |*.ico"
-            BrowseDatabasesDialogX.FilterIndex = 2
-            BrowseDatabasesDialogX.RestoreDirectory = True
-            BrowseDatabasesDialogX.CheckPathExists = True
-            BrowseDatabasesDialogX.CheckFileExists = True
-            If BrowseDatabasesDialogX.ShowDialog() = DialogResult.OK And BrowseDatabasesDialogX.FileName <> ConfigFile.Application.AppIcon Then
+            BrowseIconsDialogX.Title = "Form Icon Open File Dialog"
+            BrowseIconsDialogX.InitialDirectory = ConfigFile.Application.IconPath
+            BrowseIconsDialogX.Filter = " Icon File |*.ico"
+            BrowseIconsDialogX.FilterIndex = 2
+            BrowseIconsDialogX.RestoreDirectory = True
+            BrowseIconsDialogX.CheckPathExists = True
+            BrowseIconsDialogX.CheckFileExists = True
+            If BrowseIconsDialogX.ShowDialog() = DialogResult.OK And BrowseIconsDialogX.FileName <> ConfigFile.Application.AppIcon Then
                 ' The icon is checked before it is stored, and it is then applied to every open
                 ' form.
-                If ConfigFile.Application.ValidIcon(BrowseDatabasesDialogX.FileName) Then
-                    ConfigFile.Application.AppIcon = BrowseDatabasesDialogX.SafeFileName
+                If ConfigFile.Application.ValidIcon(BrowseIconsDialogX.FileName) Then
+                    ConfigFile.Application.AppIcon = BrowseIconsDialogX.SafeFileName
                     For Each frmX As Form In Application.OpenForms
                         frmX.Icon = New Icon(ConfigFile.Application.AppIcon)
                     Next frmX
@@ -639,7 +636,7 @@ Partial Public Class Startup
                 Application.DoEvents()
             End While
             ' The lists are cleared only after the load has finished, since the worker read these
-            ' very lists through SearchList.
+            ' very lists through ArgumentList.
             TableRequestList.Clear()
             AutoIncrementList.Clear()
             Dim UpdateKeysParameters As New ArrayList
@@ -679,7 +676,7 @@ Partial Public Class Startup
         End Try
     End Sub
     Sub StartWorker()
-        Dim SearchList As New ArrayList
+        Dim ArgumentList As New ArrayList
         Try
             'ensure the last task has completed so initial build of the display
             'dataset has occured.
@@ -687,11 +684,11 @@ Partial Public Class Startup
                 Application.DoEvents()
             End While
             'set this as a request for all tables to be returned. Even with no names in list. 
-            SearchList.Add(Main.SNLDataSet)
-            SearchList.Add("NewSketchList")
-            SearchList.Add(Main.TableNameSQLCommands)
-            SearchList.Add(TableRequestList)
-            SearchList.Add(AutoIncrementList)
+            ArgumentList.Add(Main.SNLDataSet)
+            ArgumentList.Add("NewSketchList")
+            ArgumentList.Add(Main.TableNameSQLCommands)
+            ArgumentList.Add(TableRequestList)
+            ArgumentList.Add(AutoIncrementList)
             AppThreads.workerX.WorkerReportsProgress = True
             AppThreads.workerX.WorkerSupportsCancellation = True
             progbarX.Value = 0
@@ -707,7 +704,7 @@ Partial Public Class Startup
             RemoveHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
             AddHandler AppThreads.workerX.DoWork, AddressOf AppThreads.DoWorkGetTables
             AppThreads.HoldBindings(True)
-            AppThreads.workerX.RunWorkerAsync(SearchList)
+            AppThreads.workerX.RunWorkerAsync(ArgumentList)
             While AppThreads.workerX.IsBusy
                 Application.DoEvents()
             End While
@@ -718,24 +715,24 @@ Partial Public Class Startup
         End Try
     End Sub
     Sub btnViewTextReportsClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim BrowseDatabasesDialogX As New OpenFileDialog()
+        Dim BrowseReportsDialogX As New OpenFileDialog()
         Try
-            BrowseDatabasesDialogX.Title = "Form Background Image Open File Dialog"
-            BrowseDatabasesDialogX.InitialDirectory = ConfigFile.Application.InfoPath
-            BrowseDatabasesDialogX.Filter = "Text File|*.Txt|Backup File|*.Bak"
-            BrowseDatabasesDialogX.FilterIndex = 1
-            BrowseDatabasesDialogX.RestoreDirectory = True
-            BrowseDatabasesDialogX.CheckPathExists = True
-            BrowseDatabasesDialogX.CheckFileExists = True
-            If BrowseDatabasesDialogX.ShowDialog() = DialogResult.OK Then
+            BrowseReportsDialogX.Title = "Form Background Image Open File Dialog"
+            BrowseReportsDialogX.InitialDirectory = ConfigFile.Application.InfoPath
+            BrowseReportsDialogX.Filter = "Text File|*.Txt|Backup File|*.Bak"
+            BrowseReportsDialogX.FilterIndex = 1
+            BrowseReportsDialogX.RestoreDirectory = True
+            BrowseReportsDialogX.CheckPathExists = True
+            BrowseReportsDialogX.CheckFileExists = True
+            If BrowseReportsDialogX.ShowDialog() = DialogResult.OK Then
                 ' The four-character extension is dropped, and the file is opened only when it is
                 ' one of the three report files; for example, "Report.Txt" becomes "Report". Any
                 ' other choice is ignored without a message.
-                Dim tmpstring As String = BrowseDatabasesDialogX.FileName.Remove(BrowseDatabasesDialogX.FileName.Length - 4, 4)
-                If ConfigFile.Application.DbConstraintsFileName.Contains(tmpstring) Or _
-                   ConfigFile.Application.OleDBSchemaFileName.Contains(tmpstring) Or _
-                   ConfigFile.Application.MetaSchemaFileName.Contains(tmpstring) Then
-                    Shell("Notepad.exe """ & BrowseDatabasesDialogX.FileName & """", AppWinStyle.NormalFocus)
+                Dim ReportNameX As String = BrowseReportsDialogX.FileName.Remove(BrowseReportsDialogX.FileName.Length - 4, 4)
+                If ConfigFile.Application.DbConstraintsFileName.Contains(ReportNameX) Or _
+                   ConfigFile.Application.OleDBSchemaFileName.Contains(ReportNameX) Or _
+                   ConfigFile.Application.MetaSchemaFileName.Contains(ReportNameX) Then
+                    Shell("Notepad.exe """ & BrowseReportsDialogX.FileName & """", AppWinStyle.NormalFocus)
                 End If
             End If
         Catch ex As Exception
@@ -743,20 +740,20 @@ Partial Public Class Startup
         End Try
     End Sub
     Sub btnViewXMLReportsClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim BrowseDatabasesDialogX As New OpenFileDialog()
+        Dim BrowseReportsDialogX As New OpenFileDialog()
         Try
-            BrowseDatabasesDialogX.Title = "Form Background Image Open File Dialog"
-            BrowseDatabasesDialogX.InitialDirectory = ConfigFile.Application.XmlPath
-            BrowseDatabasesDialogX.Filter = "XML File|*.XML"
-            BrowseDatabasesDialogX.FilterIndex = 1
-            BrowseDatabasesDialogX.RestoreDirectory = True
-            BrowseDatabasesDialogX.CheckPathExists = True
-            BrowseDatabasesDialogX.CheckFileExists = True
-            If BrowseDatabasesDialogX.ShowDialog() = DialogResult.OK Then
+            BrowseReportsDialogX.Title = "Form Background Image Open File Dialog"
+            BrowseReportsDialogX.InitialDirectory = ConfigFile.Application.XmlPath
+            BrowseReportsDialogX.Filter = "XML File|*.XML"
+            BrowseReportsDialogX.FilterIndex = 1
+            BrowseReportsDialogX.RestoreDirectory = True
+            BrowseReportsDialogX.CheckPathExists = True
+            BrowseReportsDialogX.CheckFileExists = True
+            If BrowseReportsDialogX.ShowDialog() = DialogResult.OK Then
                 ' Only files under XmlPath are opened. The quotes keep a path with spaces together
                 ' as a single argument to Notepad.
-                If BrowseDatabasesDialogX.FileName.Contains(ConfigFile.Application.XmlPath) Then
-                    Shell("Notepad.exe """ & BrowseDatabasesDialogX.FileName & """", AppWinStyle.NormalFocus)
+                If BrowseReportsDialogX.FileName.Contains(ConfigFile.Application.XmlPath) Then
+                    Shell("Notepad.exe """ & BrowseReportsDialogX.FileName & """", AppWinStyle.NormalFocus)
                 End If
             End If
         Catch ex As Exception
@@ -765,7 +762,7 @@ Partial Public Class Startup
     End Sub
     Sub btnEnableXMLClick(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim item As Object = CType(CType(menustripX.Items("Reports"), ToolStripMenuItem).DropDown.Items("Enable XML"), ToolStripMenuItem)
+            Dim item As ToolStripMenuItem = CType(CType(menustripX.Items("Reports"), ToolStripMenuItem).DropDown.Items("Enable XML"), ToolStripMenuItem)
             If item.Checked Then
                 Main.XMLStatus = True
             Else
@@ -776,7 +773,6 @@ Partial Public Class Startup
         End Try
     End Sub
     Sub btnContentsClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim sb As New StringBuilder
         Try
             ' A new help window is built on each click. When the help file is missing, the window
             ' shows a message instead of failing.

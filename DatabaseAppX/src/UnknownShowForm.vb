@@ -152,7 +152,6 @@ Public Class UnknownShowForm
     ''' </summary>
     Public Overrides Sub AdjustControls()
 
-        Dim widthTextBox As Integer
         Dim TextBoxX As Integer
         Dim ListBoxY As Integer
         Dim shift As Integer = 15

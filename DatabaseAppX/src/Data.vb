@@ -245,9 +245,9 @@ Public Class Data
             DbAdapter.DeleteCommand = DbCmdBuilder.GetDeleteCommand
 
             'checkout to see if any of the adapter commands are nothing
-            If If(DbAdapter.InsertCommand Is Nothing, True, False) Or _
-                If(DbAdapter.UpdateCommand Is Nothing, True, False) Or _
-                If(DbAdapter.DeleteCommand Is Nothing, True, False) Then
+            If DbAdapter.InsertCommand Is Nothing Or _
+                DbAdapter.UpdateCommand Is Nothing Or _
+                DbAdapter.DeleteCommand Is Nothing Then
                 'one of more adapter commands are nothing
                 'This is very scary. Do not allow.
 
@@ -338,7 +338,6 @@ Public Class Data
             DbAdapter.Dispose()
             DbCmdBuilder.Dispose()
             If trx IsNot Nothing Then trx.Dispose()
-            DbCmdBuilder.Dispose()
 
             NullFieldFound = False
         End Try

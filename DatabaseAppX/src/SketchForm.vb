@@ -536,8 +536,6 @@ Partial Public Class SketchForm
             gridSecondary.Columns("Host").Width = CInt(235 * FormResizeRatioX)
             gridSecondary.Columns("MusicalGuest").Width = CInt(342 * FormResizeRatioX)
             gridSecondary.Columns("Notes").Visible = False
-            ' Notes is hidden twice. The second call changes nothing.
-            gridSecondary.Columns("Notes").Visible = False
             gridSecondary.Columns("Have").Visible = False
             gridSecondary.Columns("Incomplete").Visible = False
             gridSecondary.Columns("BadShow").Visible = False

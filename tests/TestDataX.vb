@@ -18,6 +18,11 @@ Public Module TestDataX
             End Using
         End Using
         MessageControl.MsgX.TimerOn = True
+        ' Mono posts a BackgroundWorker's completion through one control, made on the first thread
+        ' that built a form, and xunit may run this test on another thread: the control is made here.
+        Dim PostControlX As New Control
+        PostControlX.CreateControl()
+        GetType(WindowsFormsSynchronizationContext).GetField("invoke_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, PostControlX)
         DatabaseAppX.My.MySettings.Default.DatabasePath = FolderX
         Main.SNLDataSet = New DataSet
         Main.XMLStatus = False
